@@ -225,6 +225,12 @@ Namespace LocalizedResources
             End Get
         End Property
         
+        Friend Shared ReadOnly Property LogsikEvaluation() As String
+            Get
+                Return ResourceManager.GetString("LogsikEvaluation", resourceCulture)
+            End Get
+        End Property
+        
         Friend Shared ReadOnly Property NotActivated() As String
             Get
                 Return ResourceManager.GetString(ResourceKeyLookup.ResourceKeyTable.GetString(792), resourceCulture)

@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System
 
-Namespace Resources
+Namespace My.Resources
     
     '''<summary>
     '''  A strongly-typed resource class, for looking up localized strings, etc.
@@ -42,6 +42,24 @@ Namespace Resources
             Set
                 resourceCulture = value
             End Set
+        End Property
+
+        Friend ReadOnly Property VersionRetrieve() As String
+            Get
+                Return ResourceManager.GetString("VersionRetrieve", resourceCulture)
+            End Get
+        End Property
+
+        Friend ReadOnly Property CopyrightText() As String
+            Get
+                Return ResourceManager.GetString("CopyrightText", resourceCulture)
+            End Get
+        End Property
+
+        Friend ReadOnly Property SeparatorNormal() As String
+            Get
+                Return ResourceManager.GetString("SeparatorNormal", resourceCulture)
+            End Get
         End Property
     End Module
 End Namespace
