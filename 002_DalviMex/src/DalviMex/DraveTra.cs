@@ -201,7 +201,7 @@ namespace DalviMex
             string hostname = "localhost";
             GetLicenseXInitValues(ref use_flexnet, ref acquire_timeout, ref hostname);
 
-            mPWLicMgr.AccessPass2 = "<LICENSE_ACCESS_PASS>";
+            mPWLicMgr.AccessPass2 = PWLicenseManager_Lib.License_Tormebex.liLicenseKey;
             mPWLicMgr.LicenseActivateForm(hostname, mProduct, 90, mInfoText, !m_bGermanLng, acquire_timeout, mVerSub, mHelpFile, true, 0);
             bool bLicense = mPWLicMgr.CheckLocalLicenseExistsAndValid(mProduct);
             mPWLicMgr = null;
@@ -220,7 +220,7 @@ namespace DalviMex
 
             PWLicenseManager_Lib.PWLicenseManager3.PWLicenseManager3 mPWLicMgr = new PWLicenseManager_Lib.PWLicenseManager3.PWLicenseManager3();
             if (mPWLicMgr == null) { err_msg = "License manager creation failed."; return false; }
-            mPWLicMgr.AccessPass2 = "<LICENSE_ACCESS_PASS>";
+            mPWLicMgr.AccessPass2 = PWLicenseManager_Lib.License_Tormebex.liLicenseKey;
             b_activated = mPWLicMgr.CheckLocalLicenseExistsAndValid(mProduct);
 
             if (!b_activated)
@@ -273,7 +273,7 @@ namespace DalviMex
             {
                 PWLicenseManager_Lib.PWLicenseManager3.PWLicenseManager3 mPWLicMgr = new PWLicenseManager_Lib.PWLicenseManager3.PWLicenseManager3();
                 if (mPWLicMgr == null) return;
-                mPWLicMgr.AccessPass2 = "<LICENSE_ACCESS_PASS>";
+                mPWLicMgr.AccessPass2 = PWLicenseManager_Lib.License_Tormebex.liLicenseKey;
 
                 bool b_activated = mPWLicMgr.CheckLocalLicenseExistsAndValid(mProduct);
                 if (b_activated)
@@ -555,7 +555,7 @@ namespace DalviMex
 
         /// <summary>
         /// Returns true whenever the version contains a 'B' in any case, even if no date can be
-        /// read. The expiry flag is set only when the fourth dot-separated part parses as a date.
+        /// read. The expiry flag is set only when the fourth to sixth dot-separated parts parse as a date.
         /// </summary>
         [MethodImpl(MethodImplOptions.NoInlining)]
         public bool IsBetaVersion(out bool bBeta_has_expired)
@@ -569,7 +569,7 @@ namespace DalviMex
                     string[] aVer = mVer.Split(new char[] { '.' });
                     if (aVer.GetLength(0) >= 4)
                     {
-                        string sBetaDate = aVer[3];
+                        string sBetaDate = string.Join(".", aVer, 3, Math.Min(3, aVer.Length - 3));
                         if (!string.IsNullOrWhiteSpace(sBetaDate))
                         {
                             try

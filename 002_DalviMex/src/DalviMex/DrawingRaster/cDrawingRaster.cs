@@ -181,9 +181,9 @@ namespace DalviMex.DrawingRaster
                             if ((myArcDirection == 0 && bProcessLines)
                                 || (myArcDirection == 1 && bProcessArcs))
                             {
-                                // Each step takes two 3-value points (x, y, z) and treats them as
+                                // Each step takes a 3-value point (x, y, z) and the next one as
                                 // one segment.
-                                for (int j = index; j < index + numCoords; j = j + 6)
+                                for (int j = index; j + 3 < index + 3 * numCoords; j = j + 3)
                                 {
                                     double[] line0 = { polylines_arr[j], polylines_arr[j + 1], polylines_arr[j + 2] };
                                     double[] line1 = { polylines_arr[j + 3], polylines_arr[j + 4], polylines_arr[j + 5] };
@@ -371,20 +371,20 @@ namespace DalviMex.DrawingRaster
                 switch (myQuadrant)
                 {
                     case 1:
-                        px = myView.AnchorPoint()[0] + myView.Width();
-                        py = myView.AnchorPoint()[1];
+                        px = myView.AnchorPoint[0] + myView.Width;
+                        py = myView.AnchorPoint[1];
                         break;
                     case 2:
-                        px = myView.AnchorPoint()[0];
-                        py = myView.AnchorPoint()[1];
+                        px = myView.AnchorPoint[0];
+                        py = myView.AnchorPoint[1];
                         break;
                     case 3:
-                        px = myView.AnchorPoint()[0];
-                        py = myView.AnchorPoint()[1] - myView.Height();
+                        px = myView.AnchorPoint[0];
+                        py = myView.AnchorPoint[1] - myView.Height;
                         break;
                     case 4:
-                        px = myView.AnchorPoint()[0] + myView.Width();
-                        py = myView.AnchorPoint()[1] - myView.Height();
+                        px = myView.AnchorPoint[0] + myView.Width;
+                        py = myView.AnchorPoint[1] - myView.Height;
                         break;
                 }
 

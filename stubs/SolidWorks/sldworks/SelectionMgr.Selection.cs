@@ -1,0 +1,10 @@
+// Stand-in for the CAD host's API (stubs/SolidWorks, one assembly): plain types named as the code uses them (classes partial), called members only, one file a type.
+namespace SolidWorks.Interop.sldworks
+{
+    public partial class SelectionMgr
+    {
+        public ModelDoc2 Document { get; set; }
+
+        public int GetSelectedObjectCount2(int Mark) { return Document.Selected.Count; }
+    }
+}

@@ -1,0 +1,11 @@
+// Stand-in for the CAD host's API (stubs/SolidWorks, one assembly): plain types named as the code uses them (classes partial), called members only, one file a type.
+namespace SolidWorks.Interop.swconst
+{
+    public enum swMessageBoxIcon_e
+    {
+        swMbWarning = 1,
+        swMbInformation = 2,
+        swMbQuestion = 3,
+        swMbStop = 4
+    }
+}
