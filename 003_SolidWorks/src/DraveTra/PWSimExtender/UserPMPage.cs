@@ -1078,6 +1078,8 @@ namespace DraveTra.PWSimExtender
             tb_j_S.Value = calc.generalInput.j_S;
             tb_q.Value = calc.generalInput.q;
             cb_useTemperature.Checked = calc.generalInput.bUseTemperature;
+            tb_T.Value = calc.generalInput.T;
+            tb_t.Value = calc.generalInput.t;
             ((PropertyManagerPageControl)tb_T).Enabled = calc.generalInput.bUseTemperature;
             ((PropertyManagerPageControl)tb_t).Enabled = calc.generalInput.bUseTemperature;
             ((PropertyManagerPageControl)cmb_werkstoff_KTmp).Enabled = calc.generalInput.bUseTemperature;

@@ -231,7 +231,7 @@ namespace DraveTra.PWSimExtender.Kernel
         public string SerializeToFile()
         {
             string sDatafolder = "";
-            pwFKM.DraveTraLib.GetDataPath2("PWSimExtender", ref sDatafolder);
+            pwFKM.DraveTraLib.GetDataPath2("PWSimExtender", out sDatafolder);
 
             string path = Path.Combine(sDatafolder, "Settings_" + BaseName + ".xml");
             XmlDocument doc = new XmlDocument();
@@ -631,6 +631,8 @@ namespace DraveTra.PWSimExtender.Kernel
                         AlternKerbn = surfaceNode.P3 - sigmaMig;
                         break;
                 }
+                // A direction without stress amplitude adds no utilisation (its sigmaASig stays 0).
+                if (sigmaMig == 0.0) continue;
 
                 // sigmaMik is only used by overload case 2.
                 double sigmaMik = sigmaMig * auslastungInput.R;
@@ -734,8 +736,8 @@ namespace DraveTra.PWSimExtender.Kernel
                 double sigmaW = auslastungInput.f_wSigma * RmNM;
 
                 // Relative stress gradient from the surface and interior mean stresses over the
-                // distance dDelta_S. Division by zero when dDelta_S or sigmaMig is 0 gives
-                // infinity or NaN; infinity is capped at 100 below.
+                // distance dDelta_S. Division by zero when dDelta_S is 0 gives infinity, which is
+                // capped at 100 below.
                 double f_sigmaGrds = (1.0 / auslastungInput.dDelta_S) * (1.0 - sigmaMigInt / sigmaMig);
 
                 // The cap keeps the value inside the highest branch below; a NaN passes the cap
@@ -1486,7 +1488,7 @@ namespace DraveTra.PWSimExtender.Kernel
             try
             {
                 string sDatafolder = "";
-                pwFKM.DraveTraLib.GetDataPath2("PWSimExtender", ref sDatafolder);
+                pwFKM.DraveTraLib.GetDataPath2("PWSimExtender", out sDatafolder);
                 if (!Directory.Exists(Path.Combine(sDatafolder, "Results")))
                 {
                     Directory.CreateDirectory(Path.Combine(sDatafolder, "Results"));
@@ -1587,7 +1589,7 @@ namespace DraveTra.PWSimExtender.Kernel
             try
             {
                 string sDatafolder = "";
-                pwFKM.DraveTraLib.GetDataPath2("PWSimExtender", ref sDatafolder);
+                pwFKM.DraveTraLib.GetDataPath2("PWSimExtender", out sDatafolder);
                 if (!Directory.Exists(Path.Combine(sDatafolder, "Results")))
                 {
                     Directory.CreateDirectory(Path.Combine(sDatafolder, "Results"));

@@ -232,7 +232,7 @@ namespace DraveTra.PWSimExtender.Kernel
                 sError = "DalviMex konnte nicht initialisiert werden.";
             bool beta_ended = false;
             // An expired beta throws from the constructor, so the object is never built.
-            if (this.m_DraveTraLib.IsBetaVersion(ref beta_ended) && beta_ended)
+            if (this.m_DraveTraLib.IsBetaVersion(out beta_ended) && beta_ended)
                 throw new Exception($"{prod_name}\nDiese Beta-Version ist abgelaufen.\nDas Programm wird beendet.");
             string errmessage = "";
             // The silent check sets lic_valid without showing a dialog; InitAndCheckValidLicense
@@ -609,7 +609,7 @@ namespace DraveTra.PWSimExtender.Kernel
             }           
 
             string sPfad = "";
-            m_DraveTraLib.GetDataPath2("PWSimExtender", ref sPfad);
+            m_DraveTraLib.GetDataPath2("PWSimExtender", out sPfad);
             int option = -1;
             // Imported result plots are only created on SOLIDWORKS 2018 or later; older versions
             // skip the plots but still show the summary.
@@ -963,7 +963,7 @@ namespace DraveTra.PWSimExtender.Kernel
                                                         Convert.ToDouble(val[9]),     // S_3
                                                         Convert.ToDouble(val[10]),     // S_Mises
                                                         null,
-                                                        new CInteriorNodeData(normals));
+                                                        new CInteriorNodeData(normals, -1, -1.0));
                 if (!this.dictInteriorNodes.ContainsKey(node_id))
                     this.dictInteriorNodes.TryAdd(node_id, node);
                 interiorNodes.TryAdd(node_id, node);
