@@ -30,7 +30,7 @@ namespace DraveTra.PWSimExtender.Tests
             string temp = Path.GetTempPath();
             if (!(Environment.GetEnvironmentVariable("MONO_REGISTRY_PATH") ?? "").StartsWith(temp) || !Environment.GetFolderPath(Environment.SpecialFolder.Personal).StartsWith(temp))
                 throw new InvalidOperationException("Run the tests with HOME and MONO_REGISTRY_PATH in a temp folder.");
-            OnUiThread(() => { });
+            OnUiThread(() => new Control().CreateControl());
             SldWorks swApp = new SldWorks();
             if (simulation)
                 swApp.LoadSimulation();
@@ -60,7 +60,9 @@ namespace DraveTra.PWSimExtender.Tests
         {
             List<string> seen = new List<string>();
             Exception error = null;
-            OnUiThread(() =>
+            // The licence dialog disposes itself while loading, which leaves Mono's modal loop of its
+            // thread closing every later dialog at once: so it runs on a thread of its own.
+            Thread thread = new Thread(() =>
             {
                 Application.ThreadException += (s, e) => seen.Add(e.Exception.GetType().Name + " " + e.Exception.StackTrace);
                 System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 300 };
@@ -75,6 +77,9 @@ namespace DraveTra.PWSimExtender.Tests
                 try { action(); } catch (Exception e) { error = e; }
                 timer.Dispose();
             });
+            thread.SetApartmentState(ApartmentState.STA);
+            thread.Start();
+            thread.Join();
             if (error != null) throw new Exception("UI: " + error.Message, error);
             return seen;
         }
