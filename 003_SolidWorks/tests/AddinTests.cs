@@ -42,8 +42,8 @@ namespace DraveTra.PWSimExtender.Tests
                 process.Kill();
 
                 Assert.Contains(seen, LicenceDialog);
-                Assert.Empty(swApp.Pages);
-                Assert.Empty(swApp.Messages);
+                Assert.DoesNotContain(swApp.Pages, p => p.Visible);
+                Assert.StartsWith("Die Lizenz für das Produkt 'PWSimExtender' ist nicht aktiviert.", swApp.Messages.Single());
             }
         }
 

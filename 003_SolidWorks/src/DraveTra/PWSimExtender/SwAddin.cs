@@ -65,13 +65,11 @@ namespace DraveTra.PWSimExtender
             if (pwFKM == null)
                 pwFKM = new cPWFKM(SwApp, this);
             string sError;
-            if (!pwFKM.InitAndCheckValidLicense(out sError))
-            {
-                if (!string.IsNullOrEmpty(sError))
-                    SwApp.SendMsgToUser(sError);
-                return;
-            }
-            if (!pwFKM.InitCosmos())
+            bool licensed = pwFKM.InitAndCheckValidLicense(out sError);
+            if (!string.IsNullOrEmpty(sError))
+                SwApp.SendMsgToUser(sError);
+            // Without a licence the page's Show tells the user so and opens nothing.
+            if (licensed && !pwFKM.InitCosmos())
                 return;
             ppage = new UserPMPage(this, pwFKM);
             ppage.Show();
