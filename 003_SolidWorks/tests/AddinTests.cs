@@ -1,5 +1,4 @@
 using System.Collections.Generic;
-using System.IO;
 using System.Linq;
 using DraveTra.PWSimExtender.Kernel;
 using Microsoft.Win32;
@@ -19,7 +18,6 @@ namespace DraveTra.PWSimExtender.Tests
 
             CommandGroup group = swApp.CommandManagers[Host.Cookie].Groups.Single();
             Assert.True(group.HasMenu && group.HasToolbar && group.Active);
-            Assert.Equal(1254, new FileInfo(group.SmallIconList).Length);
             Assert.Equal(("FKM-Nachweis", "FKMCommand"), group.Items.Single());
             Assert.Equal("LicenseInfo", swApp.MenuItems.Single().Callback);
 

@@ -6,14 +6,17 @@ Imports LocalizedResources
 Namespace PWLicenseManager_Lib.PWLicenseManager3
     ''' <summary>
     ''' Activates, returns and checks a licence at the licence server ("http://" &amp; server &amp; "/license?..."),
-    ''' and keeps the activated licence and its expiry date on this machine (HKCU Software\PWLicenseManager\Licenses).
+    ''' and keeps the activated licence and its expiry date for this process.
     ''' The server answers in lines "Key=Value": Result (OK or Refused), Reason, Expires (yyyy-MM-dd), InUse, Overall.
     ''' </summary>
     Public Class PWLicenseManager3
         Implements IPWLicenseManager3
 
         Private Const REG_ADMIN As String = "Software\PWLicenseManager\LicenseAdmin"
-        Private Const REG_LICENSES As String = "Software\PWLicenseManager\Licenses"
+        ''' <summary>
+        ''' The licences the server has activated in this process (product, expiry date): only the server's answer puts one here.
+        ''' </summary>
+        Private Shared ReadOnly s_Licenses As New Dictionary(Of String, String)
 
         Private m_bLicenseIsValid As Boolean = False
         Private m_bLicenseReturnSuccessful As Boolean = False
@@ -96,17 +99,17 @@ Namespace PWLicenseManager_Lib.PWLicenseManager3
             If answer.ContainsKey("Overall") Then m_sLicensesOverall = answer("Overall")
 
             If answer.ContainsKey("Result") AndAlso answer("Result") = "OK" Then
-                Dim key As RegistryKey = Registry.CurrentUser.CreateSubKey(REG_LICENSES)
-                If bReturnLicense Then
-                    key.DeleteValue(sProduct, False)
-                    m_sLicenseExpiresDate = ""
-                    m_bLicenseReturnSuccessful = True
-                Else
-                    If answer.ContainsKey("Expires") Then m_sLicenseExpiresDate = answer("Expires")
-                    key.SetValue(sProduct, m_sLicenseExpiresDate)
-                    m_bLicenseIsValid = True
-                End If
-                key.Close()
+                SyncLock s_Licenses
+                    If bReturnLicense Then
+                        s_Licenses.Remove(sProduct)
+                        m_sLicenseExpiresDate = ""
+                        m_bLicenseReturnSuccessful = True
+                    Else
+                        If answer.ContainsKey("Expires") Then m_sLicenseExpiresDate = answer("Expires")
+                        s_Licenses(sProduct) = m_sLicenseExpiresDate
+                        m_bLicenseIsValid = True
+                    End If
+                End SyncLock
             Else
                 If answer.ContainsKey("Reason") Then m_sReasonForFail = answer("Reason")
                 WriteToStatusLog(1, "License server refused", m_sReasonForFail, "")
@@ -139,11 +142,10 @@ Namespace PWLicenseManager_Lib.PWLicenseManager3
         End Function
 
         Public Function CheckLocalLicenseExistsAndValid(sProduct As String) As Boolean Implements IPWLicenseManager3.CheckLocalLicenseExistsAndValid
-            Dim key As RegistryKey = Registry.CurrentUser.OpenSubKey(REG_LICENSES)
-            If key Is Nothing Then Return False
-
-            Dim sExpires As String = CStr(key.GetValue(sProduct, ""))
-            key.Close()
+            Dim sExpires As String = ""
+            SyncLock s_Licenses
+                If Not s_Licenses.TryGetValue(sProduct, sExpires) Then Return False
+            End SyncLock
 
             Dim dExpires As DateTime
             If Not DateTime.TryParseExact(sExpires, "yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, dExpires) Then Return False
