@@ -142,6 +142,22 @@ namespace DalviMex.Tests
             double[] free = new double[3];
             Assert.False(raster.GetFreeCellPos(Pt(0.2, 0.15), false, ref free));
             Assert.False(raster.GetFreeCellPos(Pt(0.115, 0.105), true, ref free));
+            // a point in the sheet's last column: no neighbouring column beyond it
+            Assert.False(raster.GetFreeCellPos(Pt(0.295, 0.205), false, ref free));
+        }
+
+        [Fact]
+        public void BoundingBox_RowsBesideTheEdgeBusy_TheVerticalSearchStillCounts()
+        {
+            raster.ProcessCellsinViews();
+            for (int j = 13; j < raster.GetTotalCellMatrixColumns; j++)
+            {
+                raster.SetCellInUse(12, j);
+                raster.SetCellInUse(13, j);
+            }
+            double[] free = new double[3];
+            Assert.True(raster.GetFreeCellPos(Pt(0.115, 0.105), true, ref free));
+            Assert.Equal(Pt(0.115, 0.145), free, new Near());
         }
 
         // A point in each quadrant of the view: the free cell lies two cells to the side, or two cells up or

@@ -95,8 +95,11 @@ namespace DalviMex.Tests
             Assert.Equal(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + @"\SOFTWARE\WellaLia\PWSimExtender\", path);
 
             RegistryKey hklm = Registry.LocalMachine.CreateSubKey(@"SOFTWARE\WellaLia");
-            RegistryKey hkcu = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\WellaLia");
             hklm.SetValue("DataPath", "/shared");
+            Assert.True(lib.GetDataPath("PWSimExtender", out path));
+            Assert.Equal(Path.Combine("/shared", "PWSimExtender") + "\\", path);
+
+            RegistryKey hkcu = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\WellaLia");
             Assert.True(lib.GetDataPath("PWSimExtender", out path));
             Assert.Equal(Path.Combine("/shared", "PWSimExtender") + "\\", path);
 
@@ -238,6 +241,19 @@ namespace DalviMex.Tests
             string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".ini");
             Assert.True(Env.Lib(new SldWorks()).CreateINIFileFromRegistryPath(@"HKEY_CURRENT_USER\SOFTWARE\WellaLia", file));
             Assert.False(File.Exists(file));
+        }
+
+        [Fact]
+        public void ConfigEntry_SavedAsXml_ReadsBackTheSame()
+        {
+            ConfigModel.ConfigEntry entry = new ConfigModel.ConfigEntry { RawKey = @"HKEY_CURRENT_USER\SOFTWARE\WellaLia", KeyPrefix = "HKEY_CURRENT_USER",
+                                                                          StrippedKey = @"SOFTWARE\WellaLia", Section = "DataPath", ValueKind = "string", Value = "/data" };
+            System.Xml.Serialization.XmlSerializer xml = new System.Xml.Serialization.XmlSerializer(typeof(ConfigModel.ConfigEntry));
+            StringWriter text = new StringWriter();
+            xml.Serialize(text, entry);
+            ConfigModel.ConfigEntry read = (ConfigModel.ConfigEntry)xml.Deserialize(new StringReader(text.ToString()));
+            Assert.Equal(new[] { entry.RawKey, entry.KeyPrefix, entry.StrippedKey, entry.Section, entry.ValueKind, entry.Value },
+                         new[] { read.RawKey, read.KeyPrefix, read.StrippedKey, read.Section, read.ValueKind, read.Value });
         }
     }
 }

@@ -7,7 +7,7 @@ using System.Text;
 namespace ConfigModel
 {
     [Serializable()]
-    class ConfigEntry
+    public class ConfigEntry
     {
 
         private String keyPrefix;
@@ -89,11 +89,7 @@ namespace ConfigModel
             set { this.value = value; }
         }
 
-        /// <summary>
-        /// Uses the same element name as Value, so both properties map to the same XML element
-        /// name.
-        /// </summary>
-        [XmlElement("value", typeof(String))]
+        [XmlElement("strippedKey", typeof(String))]
         public String StrippedKey
         {
             get { return this.strippedKey; }

@@ -501,17 +501,19 @@ namespace DalviMex
         }
 
         /// <summary>
-        /// Blocks the caller until the process exits, checking every 2 seconds, and returns its
-        /// exit code. It returns -1 when the process cannot be started.
+        /// Blocks the caller until the process exits and returns its exit code. It returns -1 when
+        /// the process cannot be started.
         /// </summary>
         [MethodImpl(MethodImplOptions.NoInlining)]
         private int HelpStartApp(string lpApplicationName, string lpCommandLine)
         {
             try
             {
-                Process process = Process.Start(lpApplicationName, lpCommandLine);
-                while (!process.HasExited) System.Threading.Thread.Sleep(2000);
-                return process.ExitCode;
+                using (Process process = Process.Start(lpApplicationName, lpCommandLine))
+                {
+                    process.WaitForExit();
+                    return process.ExitCode;
+                }
             }
             catch { return -1; }
         }
@@ -686,6 +688,7 @@ namespace DalviMex
                                 catch { }
                             }
                         }
+                        dlg_info.Dispose();
                     }
                     if (soft_reg_key != null) soft_reg_key.Close();
                 }
@@ -733,8 +736,8 @@ namespace DalviMex
             string hkcu_subkey = "";
             bool b_hklm_exists;
             bool b_hkcu_exists;
-            // Both flags come back true even when the keys do not exist, because the names are
-            // then "". Registry.GetValue on "" throws, and the catch returns the default path.
+            // A flag is false when its key does not exist; the branches below then read only the
+            // other key.
             GetRegistryReadOnly(out b_hklm_exists, out b_hkcu_exists, out hklm_subkey, out hkcu_subkey);
 
             if (b_hklm_exists && b_hkcu_exists)
@@ -909,8 +912,8 @@ namespace DalviMex
 
         /// <summary>
         /// Returns the full key names, such as "HKEY_LOCAL_MACHINE\SOFTWARE\WellaLia", in the form
-        /// Registry.GetValue expects. Convert.ToString of a missing key gives "", and the flags are
-        /// set to true anyway.
+        /// Registry.GetValue expects. Convert.ToString of a missing key gives "", and its flag is
+        /// false.
         /// </summary>
         [MethodImpl(MethodImplOptions.NoInlining)]
         private void GetRegistryReadOnly(out bool b_hklm_exists, out bool b_hkcu_exists, out string hklm_subkey, out string hkcu_subkey)
@@ -923,9 +926,11 @@ namespace DalviMex
 
             try
             {
-                // The opened key is not closed. Only its name is kept.
-                hklm_subkey = Convert.ToString(HKLM.OpenSubKey("SOFTWARE\\WellaLia"));
-                b_hklm_exists = true;
+                // Only the key's name is kept; the key itself is closed again.
+                RegistryKey hklm_key = HKLM.OpenSubKey("SOFTWARE\\WellaLia");
+                hklm_subkey = Convert.ToString(hklm_key);
+                b_hklm_exists = hklm_key != null;
+                if (hklm_key != null) hklm_key.Close();
             }
             catch (System.Exception)
             {
@@ -935,8 +940,10 @@ namespace DalviMex
 
             try
             {
-                hkcu_subkey = Convert.ToString(HKCU.OpenSubKey("SOFTWARE\\WellaLia"));
-                b_hkcu_exists = true;
+                RegistryKey hkcu_key = HKCU.OpenSubKey("SOFTWARE\\WellaLia");
+                hkcu_subkey = Convert.ToString(hkcu_key);
+                b_hkcu_exists = hkcu_key != null;
+                if (hkcu_key != null) hkcu_key.Close();
             }
             catch (System.Exception)
             {
@@ -956,8 +963,10 @@ namespace DalviMex
 
             try
             {
-                hklm_subkey = Convert.ToString(HKLM.OpenSubKey("SOFTWARE\\SolidLine"));
-                b_hklm_exists = true;
+                RegistryKey hklm_key = HKLM.OpenSubKey("SOFTWARE\\SolidLine");
+                hklm_subkey = Convert.ToString(hklm_key);
+                b_hklm_exists = hklm_key != null;
+                if (hklm_key != null) hklm_key.Close();
             }
             catch (System.Exception)
             {
@@ -967,8 +976,10 @@ namespace DalviMex
 
             try
             {
-                hkcu_subkey = Convert.ToString(HKCU.OpenSubKey("SOFTWARE\\SolidLine"));
-                b_hkcu_exists = true;
+                RegistryKey hkcu_key = HKCU.OpenSubKey("SOFTWARE\\SolidLine");
+                hkcu_subkey = Convert.ToString(hkcu_key);
+                b_hkcu_exists = hkcu_key != null;
+                if (hkcu_key != null) hkcu_key.Close();
             }
             catch (System.Exception)
             {
@@ -1001,7 +1012,7 @@ namespace DalviMex
                 string val_data_path = Convert.ToString(Registry.GetValue(hklm_subkey, sKeyNameProduct, ""));
                 if (!string.IsNullOrEmpty(val_data_path))
                 {
-                    MessageBox.Show(@"Connection into global registry Software\WellaLia has already been established by a different computer program!\nConnection into registry Software\WellaLia with write access coud not be established.");
+                    MessageBox.Show("Connection into global registry Software\\WellaLia has already been established by a different computer program!\nConnection into registry Software\\WellaLia with write access coud not be established.");
                     return false;
                 }
             }
@@ -1017,7 +1028,7 @@ namespace DalviMex
                 }
                 catch (System.Exception e)
                 {
-                    MessageBox.Show(@"Connection into global registry Software\WellaLia has failed because of the following reason:\n" + e.Message.ToString());
+                    MessageBox.Show("Connection into global registry Software\\WellaLia has failed because of the following reason:\n" + e.Message.ToString());
                     return false;
                 }
             }
@@ -1048,7 +1059,7 @@ namespace DalviMex
                 string val_data_path = Convert.ToString(Registry.GetValue(hklm_subkey, sKeyNameProduct, ""));
                 if (!string.IsNullOrEmpty(val_data_path))
                 {
-                    MessageBox.Show(@"Connection into global registry Software\SolidLine has already been established by a different computer program!\nConnection into registry Software\SolidLine with write access coud not be established.");
+                    MessageBox.Show("Connection into global registry Software\\SolidLine has already been established by a different computer program!\nConnection into registry Software\\SolidLine with write access coud not be established.");
                     return false;
                 }
             }
@@ -1064,7 +1075,7 @@ namespace DalviMex
                 }
                 catch (System.Exception e)
                 {
-                    MessageBox.Show(@"Connection into global registry Software\SolidLine has failed because of the following reason:\n" + e.Message.ToString());
+                    MessageBox.Show("Connection into global registry Software\\SolidLine has failed because of the following reason:\n" + e.Message.ToString());
                     return false;
                 }
             }
@@ -1786,7 +1797,7 @@ namespace DalviMex
                         sp = "2";
                     else if ((iDay >= 127) && (iDay < 182))
                         sp = "2";
-                    else if ((iDay > 182) && (iDay < 322))
+                    else if ((iDay >= 182) && (iDay < 322))
                         sp = "3";
                     else if (iDay >= 322)
                         sp = "4";

@@ -138,10 +138,10 @@ namespace DalviMex
                 dt.GetDynamicProperty(sectionKeyName).SetReadOnly(false);
 
                 //Some hints are added here for our grid to enrich Ini-dialog window:
-                SectionData section1 = ini.Sections.Where(x => x.SectionName.Equals(sectionKeyNameSplit[0])).First();
+                SectionData section1 = ini.Sections.Where(x => x.SectionName.Equals(sectionKeyNameSplit[0])).FirstOrDefault();
                 if (section1 != null)
                 {
-                    KeyData key1 = section1.Keys.Where(x => x.KeyName.Equals(sectionKeyNameSplit[1])).First();
+                    KeyData key1 = section1.Keys.Where(x => x.KeyName.Equals(sectionKeyNameSplit[1])).FirstOrDefault();
                     if (key1 != null)
                     {
                         // The key's comment lines become the grid description, joined with
@@ -166,10 +166,10 @@ namespace DalviMex
         {
             // The descriptor name has the form "section|key", set when the grid was built in Load.
             string[] sectionKeyName = e.ChangedItem.PropertyDescriptor.Name.Split(new char[] { '|' });
-            SectionData section = ini.Sections.Where(x => x.SectionName.Equals(sectionKeyName[0])).First();
+            SectionData section = ini.Sections.Where(x => x.SectionName.Equals(sectionKeyName[0])).FirstOrDefault();
             if (section != null)
             {
-                KeyData duplKey = section.Keys.Where(x => x.KeyName.Equals(sectionKeyName[1])).First();
+                KeyData duplKey = section.Keys.Where(x => x.KeyName.Equals(sectionKeyName[1])).FirstOrDefault();
                 // Edits go straight into the parsed data held in memory, and nothing is written
                 // until Save. A bool is stored with its ToString form, so the file gets "True" or
                 // "False".

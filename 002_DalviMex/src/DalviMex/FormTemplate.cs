@@ -158,7 +158,12 @@ namespace DalviMex
         public Form UsedForm
         {
             [MethodImpl(MethodImplOptions.NoInlining)] get { return usedForm; }
-            [MethodImpl(MethodImplOptions.NoInlining)] set { usedForm = value; }
+            [MethodImpl(MethodImplOptions.NoInlining)] set
+            {
+                usedForm = value;
+                MaximizeButton.Visible = usedForm == null || usedForm.MaximizeBox;
+                MinimizeButton.Visible = usedForm == null || usedForm.MinimizeBox;
+            }
         }
 
         #endregion Properties
@@ -170,8 +175,8 @@ namespace DalviMex
         {
             InitializeComponent();
             // The constructor always finds usedForm null, since a field can only be set after
-            // construction, so this return always runs and both buttons start visible whatever the
-            // form's MaximizeBox and MinimizeBox say.
+            // construction, so this return always runs and both buttons start visible; the UsedForm
+            // setter hides them as the form's MaximizeBox and MinimizeBox say.
             if (usedForm == null) return;
             if (!usedForm.MaximizeBox)
                 MaximizeButton.Visible = false;

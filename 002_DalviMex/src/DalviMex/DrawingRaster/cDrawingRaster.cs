@@ -750,10 +750,10 @@ namespace DalviMex.DrawingRaster
                             //No free cell found... there are no free cell from here...
                             if (iQ1Row == -1)
                             {
-                                bResult = false;
+                                if (bCheckQ12) bResult = false;
                                 // The start cell is used as a fallback so that a point can still
-                                // be produced. The false result tells the caller that this cell
-                                // was not proven free.
+                                // be produced. When this direction is searched, the false result
+                                // tells the caller that this cell was not proven free.
                                 iQ1Row = startRow;
                             }
                         }
@@ -764,7 +764,7 @@ namespace DalviMex.DrawingRaster
                             //No free cell found... there are no free cell from here...
                             if (iQ4Col == -1)
                             {
-                                bResult = false;
+                                if (bCheckQ14) bResult = false;
                                 iQ4Col = startCol;
                             }
                         }
@@ -822,7 +822,7 @@ namespace DalviMex.DrawingRaster
                             //No free cell found... there are no free cell from here...
                             if (iQ1Row == -1)
                             {
-                                bResult = false;
+                                if (bCheckQ12) bResult = false;
                                 iQ1Row = startRow;
                             }
                         }
@@ -833,7 +833,7 @@ namespace DalviMex.DrawingRaster
                             //No free cell found... there are no free cell from here...
                             if (iQ2Col == -1)
                             {
-                                bResult = false;
+                                if (bCheckQ14) bResult = false;
                                 iQ2Col = startCol;
                             }
                         }
@@ -889,7 +889,7 @@ namespace DalviMex.DrawingRaster
                             //No free cell found... there are no free cell from here...
                             if (iQ2Row == -1)
                             {
-                                bResult = false;
+                                if (bCheckQ12) bResult = false;
                                 iQ2Row = startRow;
                             }
                         }
@@ -900,7 +900,7 @@ namespace DalviMex.DrawingRaster
                             //No free cell found... there are no free cell from here...
                             if (iQ3Col == -1)
                             {
-                                bResult = false;
+                                if (bCheckQ14) bResult = false;
                                 iQ3Col = startCol;
                             }
                         }
@@ -954,7 +954,7 @@ namespace DalviMex.DrawingRaster
                             //No free cell found... there are no free cell from here...
                             if (iQ3Col == -1)
                             {
-                                bResult = false;
+                                if (bCheckQ14) bResult = false;
                                 iQ3Col = startCol;
                             }
                         }
@@ -965,7 +965,7 @@ namespace DalviMex.DrawingRaster
                             //No free cell found... there are no free cell from here...
                             if (iQ4Row == -1)
                             {
-                                bResult = false;
+                                if (bCheckQ12) bResult = false;
                                 iQ4Row = startRow;
                             }
                         }
@@ -1027,6 +1027,8 @@ namespace DalviMex.DrawingRaster
             if (row >= GetTotalCellMatrixRows) row = (GetTotalCellMatrixRows - 1);
 
             col = iCol;
+            // A neighbouring column outside the grid holds no free cell.
+            if (col < 0 || col >= GetTotalCellMatrixColumns) return iResult;
 
             if (iDirection < 0)
             {
@@ -1067,6 +1069,8 @@ namespace DalviMex.DrawingRaster
             if (col >= GetTotalCellMatrixColumns) col = (GetTotalCellMatrixColumns - 1);
 
             row = iRow;
+            // A neighbouring row outside the grid holds no free cell.
+            if (row < 0 || row >= GetTotalCellMatrixRows) return iResult;
 
             if (iDirection < 0)
             {

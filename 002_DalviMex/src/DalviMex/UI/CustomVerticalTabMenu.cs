@@ -62,6 +62,7 @@ namespace DalviMex.UI
         {
             if (UsedTabControl != null)
             {
+                UsedTabControl.SelectedIndexChanged -= UsedTabControl_SelectedIndexChanged;
                 UsedTabControl.SelectedIndexChanged += UsedTabControl_SelectedIndexChanged;
 
                 if (UsedTabControl_HideTabs)
@@ -80,6 +81,7 @@ namespace DalviMex.UI
                 }
 
                 //Load Names
+                foreach (Control c in tableLayoutPanel1.Controls.Cast<Control>().ToList()) c.Dispose();
                 tableLayoutPanel1.Controls.Clear();
                 tableLayoutPanel1.RowStyles.Clear();
                 // One row more than there are pages, but only the page rows get a 30-pixel style.
@@ -120,6 +122,7 @@ namespace DalviMex.UI
                 currentNames = listNames;
 
                 // Load names
+                foreach (Control c in tableLayoutPanel1.Controls.Cast<Control>().ToList()) c.Dispose();
                 tableLayoutPanel1.Controls.Clear();
                 tableLayoutPanel1.RowStyles.Clear();
                 tableLayoutPanel1.RowCount = listNames.Count + 1;
