@@ -998,9 +998,8 @@ namespace DraveTra.PWSimExtender
 
                     if (E == -1 || RpN == -1 || RmN == -1)
                     {
-                        // The lookup uses the material name stored in calc, which can differ from
-                        // the current simulation material.
-                        pwFKM.ParseMaterialDatabase(calc.sCurrMaterial, out E, out RpN, out RmN);
+                        // The lookup uses the current simulation material.
+                        pwFKM.ParseMaterialDatabase(currCalc.sCurrMaterial, out E, out RpN, out RmN);
                         if (E == -1 || RpN == -1 || RmN == -1)
                         {
                             userAddin.SwApp.SendMsgToUser("Die Material Eigenschaften 'EX', 'SIGYLD' und 'SIGXT' des verwendeten Simulation Materials konnten nicht ausgelesen werden. Bitte prüfen Sie die Eingabeparameter 'E', 'RpN', und 'RmN'.");

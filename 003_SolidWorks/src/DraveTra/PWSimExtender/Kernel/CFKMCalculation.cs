@@ -857,7 +857,7 @@ namespace DraveTra.PWSimExtender.Kernel
                             {
                                 f_R = (3.0 + f_M) / ((1.0 + f_M) * (3.0 + f_M * (AlternKerbn / sigmaMig)));
                             }
-                            if (auslastungInput.R >= 0.5)
+                            if (auslastungInput.R >= 0.5 && auslastungInput.R <= 1.0)
                             {
                                 f_R = (3.0 + f_M) / (Math.Pow(1.0 + f_M, 2.0) * 3.0);
                             }
@@ -904,9 +904,7 @@ namespace DraveTra.PWSimExtender.Kernel
                             {
                                 f_R = ((3.0 + f_M) / (1.0 + f_M) - f_M * Rma_man) / (3.0 - f_M);
                             }
-                            // This bound is 3 + f_M, not the bound in the branch above, so ratios
-                            // between the two leave f_R unchanged at 0.
-                            if (Rma_man >= 1*(3.0 + f_M))
+                            if (Rma_man >= 1*((3.0 + f_M) / Math.Pow(1.0 + f_M, 2.0)))
                             {
                                 f_R = (3.0 + f_M) / (3.0 * Math.Pow(1.0 + f_M, 2.0));
                             }
@@ -977,7 +975,7 @@ namespace DraveTra.PWSimExtender.Kernel
                         // keeps K_T at 1.
                         case 0:
                             {
-                                K_T = 1.0 * Math.Pow(10.0, -3.0) * generalInput.T;
+                                K_T = 1.0 - 1.4 * Math.Pow(10.0, -3.0) * (generalInput.T - 60.0);
                             }
                             break;
                         case 1:
@@ -1396,11 +1394,14 @@ namespace DraveTra.PWSimExtender.Kernel
         /// Runs the static check over every surface node of every element on the progress dialog's
         /// worker, then writes one "node,utilisation" line per distinct node to
         /// Results/&lt;NameStatisch&gt;.csv. Returns false on cancel or when writing fails. The CSV
-        /// builders and the running maximum are fields that are never cleared, so a second call
-        /// adds to the first.
+        /// builders and the running maximum start empty on each call.
         /// </summary>
         public bool CalcStatisch(ConcurrentDictionary<long, CElement> elements)
         {
+            statischCSV.Clear();
+            statischCSV_ResultPlot.Clear();
+            _Statisch_Auslastung = 0;
+            statisch_nodeAuslastung = null;
             ConcurrentDictionary<long, CNode> dic = new ConcurrentDictionary<long, CNode>();
 
             bool bCancelled = false;
@@ -1478,6 +1479,7 @@ namespace DraveTra.PWSimExtender.Kernel
                 };
             // ShowDialog blocks until the dialog closes, so the code below sees the finished loop.
             progress.ShowDialog();
+            progress.Dispose();
             progress = null;
 
             if (bCancelled == true)
@@ -1512,6 +1514,10 @@ namespace DraveTra.PWSimExtender.Kernel
         /// </summary>
         public bool CalcErmuedung(ConcurrentDictionary<long, CElement> elements)
         {
+            ermuedungCSV.Clear();
+            ermuedungCSV_ResultPlot.Clear();
+            _Ermuedung_Auslastung = 0;
+            ermuedung_nodeAuslastung = null;
             ConcurrentDictionary<long, CNode> dic = new ConcurrentDictionary<long, CNode>();
 
             bool bCancelled = false;
@@ -1579,6 +1585,7 @@ namespace DraveTra.PWSimExtender.Kernel
                     e.Result = true;
                 };
             progress.ShowDialog();
+            progress.Dispose();
             progress = null;
 
             if (bCancelled == true)

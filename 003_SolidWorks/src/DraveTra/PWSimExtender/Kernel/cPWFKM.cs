@@ -414,17 +414,21 @@ namespace DraveTra.PWSimExtender.Kernel
                     progress.Invoke((MethodInvoker) delegate { progress.Text = "Initialisierung - SW GetSurfaceNodesAndNormals"; });
                     this.GetSurfaceNodesAndNormals();
                     // Any of the three surface outputs coming back as DBNull means no surface
-                    // nodes or normals exist, and the worker stops before the stress steps.
+                    // nodes or normals exist, and the run stops before the stress steps.
                     if (this.nodesSurface == DBNull.Value || this.nodesSurface_NumNormals == DBNull.Value || this.nodesSurface_NormalVecs == DBNull.Value)
                     {
                         this.swApp.SendMsgToUser("Auf der Oberfläche des aktuellen Netzes konnten keine Knoten (und Normal Vektoren) ermittelt werden.");
+                        bCancelled = true;
                         return;
                     }
                     this.GetNodesWithCorrespondingNormalVectors();
-                    // A failed tensor read only shows a message; the rest of the worker still runs
-                    // with whatever array came back.
+                    // A failed tensor read shows a message and ends the run.
                     if (!this.GetStressTensorValuesForAllNodesOfElement(out tensorValuesSurfaceElements))
+                    {
                         this.SwApp.SendMsgToUser("Error getting stress tensor values");
+                        bCancelled = true;
+                        return;
+                    }
 
                     int iError = -1;
                     progress.Invoke((MethodInvoker) delegate { progress.Text = "Initialisierung - SW GetStress"; });
@@ -443,16 +447,17 @@ namespace DraveTra.PWSimExtender.Kernel
                 catch (Exception ex)
                 {
                     progress.Errors.Add("=> Initialisierung\n" + ex.Message);
+                    bCancelled = true;
                 }
-                // Result is set to true even after an exception, because errors are only collected
-                // in progress.Errors.
+                // Result is set to true even after an exception; the errors are collected in
+                // progress.Errors and shown when the dialog closes.
                 e.Result = true;
             };
 
             progress.ShowDialog();
+            progress.Dispose();
             progress = null;
-            // Only a cancel ends the run here; a failed initialisation still goes on to the next
-            // step.
+            // A cancel or a failed initialisation ends the run here.
             if (bCancelled) return;
 
             ConcurrentDictionary<string, object[]> dictStressValues = new ConcurrentDictionary<string, object[]>();
@@ -500,6 +505,7 @@ namespace DraveTra.PWSimExtender.Kernel
             };
             
             progress.ShowDialog();
+            progress.Dispose();
             progress = null;
             if (bCancelled) return;
 
@@ -509,9 +515,9 @@ namespace DraveTra.PWSimExtender.Kernel
             */
             ConcurrentDictionary<long, CElement> elements = new ConcurrentDictionary<long, CElement>();
             ConcurrentDictionary<long, CNode> solidNodes  = new ConcurrentDictionary<long, CNode>();
-            // The progress object passed in is replaced inside ProcessStep3, so cancelling there
-            // does not set bCancelled here.
-            this.ProcessStep3(tensorValuesSurfaceElements, dictStressValues, progress, out elements, out solidNodes);
+            // The progress object passed in is replaced inside ProcessStep3; cancelling there sets
+            // bCancelled here.
+            this.ProcessStep3(tensorValuesSurfaceElements, dictStressValues, progress, out elements, out solidNodes, ref bCancelled);
             if (bCancelled) return;
 
             /*
@@ -533,6 +539,7 @@ namespace DraveTra.PWSimExtender.Kernel
                     e.Result = true;
                 };
                 progress.ShowDialog();
+                progress.Dispose();
                 progress = null;
                 long lCounter = 0;
                 progress = new FormProgress();
@@ -583,6 +590,7 @@ namespace DraveTra.PWSimExtender.Kernel
                     e.Result = true;
                 };
                 progress.ShowDialog();
+                progress.Dispose();
                 progress = null;
             }
             if (bCancelled) return;
@@ -728,8 +736,9 @@ namespace DraveTra.PWSimExtender.Kernel
         /// Groups every tensor record by element id into CElement objects and collects every node
         /// it sees in solidNodes; both dictionaries are handed back only after the dialog closes.
         /// </summary>
-        public void ProcessStep3(object[] tensorValuesSurfaceElements, ConcurrentDictionary<string, object[]> dictStressValues, FormProgress progress, out ConcurrentDictionary<long, CElement> elements_out, out ConcurrentDictionary<long, CNode> solidNodes_out)
+        public void ProcessStep3(object[] tensorValuesSurfaceElements, ConcurrentDictionary<string, object[]> dictStressValues, FormProgress progress, out ConcurrentDictionary<long, CElement> elements_out, out ConcurrentDictionary<long, CNode> solidNodes_out, ref bool bCancelled)
         {
+            bool bStepCancelled = false;
             ConcurrentDictionary<long, CElement> elements = new ConcurrentDictionary<long, CElement>();
             ConcurrentDictionary<long, CNode> solidNodes  = new ConcurrentDictionary<long, CNode>();
             long lCounter                                 = 0;
@@ -745,7 +754,7 @@ namespace DraveTra.PWSimExtender.Kernel
                 // so the dialog stays open until every record is done.
                 Task task = new Task(() =>
                 {
-                    Parallel.For(0, tensorValuesSurfaceElements.Length, (int i) =>
+                    Parallel.For(0, tensorValuesSurfaceElements.Length, (int i, ParallelLoopState state) =>
                     {
                         object[] tensorValuesSurfaceElement = (object[])tensorValuesSurfaceElements[i];
                         try
@@ -754,7 +763,7 @@ namespace DraveTra.PWSimExtender.Kernel
 
                             // ContainsKey followed by a separate add is not atomic; two threads
                             // seeing a new id at once both build a CElement, and only one TryAdd
-                            // wins, so the nodes the other one collected are dropped.
+                            // wins, so the other one hands its nodes to the winner.
                             if (elements.ContainsKey(id))
                             { // add stress values for surface node
                                 ConcurrentDictionary<long, CNode> surfaceNodes  = elements[id].SurfaceNodes;
@@ -781,7 +790,11 @@ namespace DraveTra.PWSimExtender.Kernel
                                 if (!solidNodes.ContainsKey(rrr.NodeIndex))
                                     solidNodes.TryAdd(rrr.NodeIndex, rrr);
                                 CElement demo = new CElement(id, CElement.ElementTypes_e.SURFACE, meshtype, surfaceNodes, interiorNodes);
-                                elements.TryAdd(id, demo);
+                                if (!elements.TryAdd(id, demo))
+                                {
+                                    foreach (var n in surfaceNodes) elements[id].SurfaceNodes.TryAdd(n.Key, n.Value);
+                                    foreach (var n in interiorNodes) elements[id].InteriorNodes.TryAdd(n.Key, n.Value);
+                                }
                             }
                             
                             lock (countLock)
@@ -790,12 +803,13 @@ namespace DraveTra.PWSimExtender.Kernel
                                 lCounter++;
                                 progress.bw.ReportProgress(percentage);
                             }
-                            // Cancelling sets e.Cancel, but the loop keeps going and the worker
-                            // still ends with Result = true.
+                            // Cancelling stops the loop and is handed back to the caller.
                             if (progress.bw.CancellationPending)
                             {
+                                bStepCancelled = true;
                                 e.Cancel = true;
                                 e.Result = false;
+                                state.Stop();
                             }
                         }
                         catch (Exception ex)
@@ -821,7 +835,9 @@ namespace DraveTra.PWSimExtender.Kernel
                 sw.Stop();
             };
             progress.ShowDialog();
+            progress.Dispose();
             progress     = null;
+            bCancelled   = bStepCancelled;
             elements_out = elements;
             solidNodes_out = solidNodes;
         }
@@ -996,11 +1012,11 @@ namespace DraveTra.PWSimExtender.Kernel
                         XmlNode pSIGYLD             = physicalproperties.SelectSingleNode("SIGYLD");
                         XmlNode pSIGXT              = physicalproperties.SelectSingleNode("SIGXT");
                         if (pEX != null)
-                            dPropertyValue_EX       = Convert.ToDouble(pEX.Attributes["value"].Value);
+                            dPropertyValue_EX       = Convert.ToDouble(pEX.Attributes["value"].Value, System.Globalization.CultureInfo.InvariantCulture);
                         if (pSIGYLD != null)
-                            dPropertyValue_SIGYLD   = Convert.ToDouble(pSIGYLD.Attributes["value"].Value);
+                            dPropertyValue_SIGYLD   = Convert.ToDouble(pSIGYLD.Attributes["value"].Value, System.Globalization.CultureInfo.InvariantCulture);
                         if (pSIGXT != null)
-                            dPropertyValue_SIGXT    = Convert.ToDouble(pSIGXT.Attributes["value"].Value);
+                            dPropertyValue_SIGXT    = Convert.ToDouble(pSIGXT.Attributes["value"].Value, System.Globalization.CultureInfo.InvariantCulture);
                         return true;
                     }
                 }
