@@ -88,11 +88,11 @@ Public Class LicenseControl
         Dim Point As System.Drawing.Point
     End Structure
     Private Sub ClearBuffer()
-        Dim myKpLoesche As NativeMessage
+        Dim myMessage As NativeMessage
         Try
             Do
                 'loop until buffer is clear 
-            Loop While (PeekMessage(myKpLoesche, System.IntPtr.Zero, 512, 525, 1))
+            Loop While (PeekMessage(myMessage, System.IntPtr.Zero, 512, 525, 1))
         Catch ex As Exception
             _licenseManager.WriteToStatusLog(1, "Exception while deleting keyboard buffer", ex.Message, System.Environment.StackTrace)
         End Try
@@ -475,7 +475,7 @@ Public Class LicenseControl
             If ProxyHostTextBox1.Text <> "" And ProxyPortTextBox1.Text <> "" Then
                 Dim DatenEingetragenOK As Boolean = False
 
-                'ZENMEFEN für Proxy muss angegeben werden
+                'Anmeldedaten für Proxy müssen angegeben werden
                 If UsernameTextBox1.Text <> "" Or PasswordTextBox1.Text <> "" Then
                     If UsernameTextBox1.Text <> "" And PasswordTextBox1.Text = "" Then
                         ReportLabel1.Text = LocalizedText.EnterPass
@@ -708,7 +708,7 @@ Public Class LicenseControl
             If ProxyHostTextBox1.Text <> "" And ProxyPortTextBox1.Text <> "" Then
                 Dim DatenEingetragenOK As Boolean = False
 
-                'ZENMEFEN für Proxy muss angegeben werden
+                'Anmeldedaten für Proxy müssen angegeben werden
                 If UsernameTextBox1.Text <> "" Or PasswordTextBox1.Text <> "" Then
                     If UsernameTextBox1.Text <> "" And PasswordTextBox1.Text = "" Then
                         ReportLabel1.Text = LocalizedText.EnterPass
@@ -864,7 +864,6 @@ Public Class LicenseControl
     Private Sub Button2ServerIP_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveIPButton1.Click
         m_ServerIP = ServerIPTextBox1.Text.ToString
 
-        'neu
         GroupBox2.Visible = False
         GroupBox5.Visible = False
 
@@ -1073,7 +1072,7 @@ Public Class LicenseControl
         End If
     End Sub
 
-    Private Sub btn_check4updates_Click(sender As Object, e As EventArgs) Handles btn_checkUpdate.Click
+    Private Sub btn_checkUpdate_Click(sender As Object, e As EventArgs) Handles btn_checkUpdate.Click
 
         Dim sLongMsg As String = ""
         Dim sShortMsg As String = ""
@@ -1113,8 +1112,8 @@ Public Class LicenseControl
             Dim sEffectiveProduct As String
             sEffectiveProduct = sProduct
             If sProduct.Contains("_") Then
-                Dim p() As String = sProduct.Split("_")
-                If IsNumeric(p(UBound(p))) Then
+                Dim sProductParts() As String = sProduct.Split("_")
+                If IsNumeric(sProductParts(UBound(sProductParts))) Then
 
                     sEffectiveProduct = sProduct.Substring(0, sProduct.LastIndexOf("_"))
                 End If
@@ -1125,9 +1124,9 @@ Public Class LicenseControl
                 Do While sr.Peek > 0
                     sLine = sr.ReadLine
                     If sLine.StartsWith(sEffectiveProduct & "=") Then
-                        Dim s2 = sLine.Replace(sEffectiveProduct & "=", "").Split(";")
-                        Dim sprodvers = s2(0).Split(".")
-                        Dim sRemarks = s2(1).Split(",")
+                        Dim sEntryParts = sLine.Replace(sEffectiveProduct & "=", "").Split(";")
+                        Dim sprodvers = sEntryParts(0).Split(".")
+                        Dim sRemarks = sEntryParts(1).Split(",")
 
                         'Nachprüfung verfügbare Main Version > Installierte Main Version
                         If (CInt(sprodvers(0)) > CInt(sVersionArr(0))) Then

@@ -24,7 +24,7 @@ Public Class LicenseForm
     Private sHelpPath As String
 
     '------------------------------------------------------------
-    Private Const GWL_STYLE As Integer = -8
+    Private Const GWL_HWNDPARENT As Integer = -8
 
     Dim sAccessPass As String = ""
     Dim lHWND As Long
@@ -44,8 +44,8 @@ Public Class LicenseForm
     End Sub
 
     '------------------------------------------------------------
-    Private Function SetWindowStyle(ByVal hWnd As IntPtr, ByVal iStyle As Integer) As Integer
-        Return SetWindowLong(hWnd, GWL_STYLE, iStyle)
+    Private Function SetWindowOwner(ByVal hWnd As IntPtr, ByVal iOwnerHwnd As Integer) As Integer
+        Return SetWindowLong(hWnd, GWL_HWNDPARENT, iOwnerHwnd)
     End Function
 
     '------------------------------------------------------------
@@ -90,9 +90,9 @@ Public Class LicenseForm
 
                 'Do not set HWND if -1
                 If lHWND <> -1 Then
-                    ' lHWND is used as the new window style value, not as a handle. CInt throws if
-                    ' the value is outside the Integer range, and the Catch below logs that.
-                    SetWindowStyle(Me.Handle, CInt(lHWND))
+                    ' lHWND becomes the dialog's owner window. CInt throws if the value is outside
+                    ' the Integer range, and the Catch below logs that.
+                    SetWindowOwner(Me.Handle, CInt(lHWND))
                 End If
 
             Catch exc As Exception

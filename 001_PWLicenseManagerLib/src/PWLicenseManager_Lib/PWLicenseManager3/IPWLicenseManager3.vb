@@ -26,7 +26,6 @@ Namespace PWLicenseManager_Lib.PWLicenseManager3
 
         Function CheckLocalLicenseExistsAndValid(sProduct As String) As Boolean
 
-        ' New interface getter
         ReadOnly Property ErrorText As String
 
     End Interface
