@@ -7,7 +7,6 @@ using SolidWorks.Interop.sldworks;
 using SolidWorks.Interop.swconst;
 using SolidWorksTools;
 using SolidWorksTools.File;
-using DraveTra.Helper.SolidWorks;
 using DraveTra.PWSimExtender.Kernel;
 
 
@@ -338,7 +337,7 @@ namespace DraveTra.PWSimExtender
         protected void CreatePropertyManagerPage()
         {
             int Errors = -1;
-            // Okay and Cancel buttons, plus the extra option flag 8192 passed as it stands.
+            // Okay and Cancel buttons, plus option flag 8192.
             int options = (int)(swPropertyManagerPageOptions_e.swPropertyManagerOptions_OkayButton | swPropertyManagerPageOptions_e.swPropertyManagerOptions_CancelButton) | 8192;
 
             // The handler gets the same add-in and pwFKM object as this page, so page events act
@@ -388,7 +387,7 @@ namespace DraveTra.PWSimExtender
             {
                 cntrl = (IPropertyManagerPageNumberbox)group.AddControl((int)control[0], (short)control[1], (string)control[2], (short)control[3], (int)control[4], (string)control[5]);
                 cntrl.Style = (int)swNumberboxStyle_e.swNumberBoxStyle_ComboEditBox;
-                cntrl.SetRange2((int)range[2], (double)Convert.ToDouble(range[0]), (double)Convert.ToDouble(range[1]), true, 1, 1, 1);
+                cntrl.SetRange2((int)range[2], Convert.ToDouble(range[0]), Convert.ToDouble(range[1]), true, 1, 1, 1);
                 cntrl.DisplayedUnit = (int)range[3];
             }
 
@@ -452,7 +451,7 @@ namespace DraveTra.PWSimExtender
 
             cmb_lastCalculations = (IPropertyManagerPageCombobox)group4.AddControl(cmb_lastCalculations_ID, controlTypeCombobox, "", align, options, "");
             if (cmb_lastCalculations != null)
-                ((IPropertyManagerPageControl)cmb_lastCalculations).Width = tb_K_p_ID;
+                ((IPropertyManagerPageControl)cmb_lastCalculations).Width = 60;
             
             lb_Ergebnis = (IPropertyManagerPageLabel)group4.AddControl(lb_Ergebnis_ID, controlType, "", align, options, "");
 
@@ -467,9 +466,8 @@ namespace DraveTra.PWSimExtender
                 // pwFKM.
                 cntrl.Enabled = false;
                 cntrl.Top = 0;
-                // Left is set to the value of btn_exportInput_ID, which is 65, and the clear
-                // button is placed at 90 on the same top line.
-                cntrl.Left = btn_exportInput_ID;
+                // The clear button is placed at 90 on the same top line.
+                cntrl.Left = 65;
             }
 
             btn_clearLastCalculations = (IPropertyManagerPageBitmapButton)group4.AddControl(btn_clearLastCalculations_ID, controlTypeButton, "", align, options, "Liste der letzten Berechnungsergebnisse leeren");
@@ -608,37 +606,35 @@ namespace DraveTra.PWSimExtender
                                                                      new Object[] {  tb_K_Tp_ID,     controlTypeNumberbox, "", align, options, "" }, null);
             CreateControl(ref group2, ref lb_K_Ttp, ref tb_K_Ttp, new Object[] { lb_K_Ttp_ID,     controlType, "Temperaturfaktor (K_Ttp)", align, options, "Temperaturfaktor (K_Ttp)" },    
                                                                      new Object[] {   tb_K_Ttp_ID,     controlTypeNumberbox, "", align, options, "" }, null);
-            // The upper bound is the value of group2ID, so C_m accepts -100 to 100; the same
-            // applies to the other boxes here that use group2ID.
+            // C_m, C_p and the a_T, b_T and c_T constants accept -100 to 100.
             CreateControl(ref group2, ref lb_C_m, ref tb_C_m, new Object[] {     lb_C_m_ID,     controlType, " (C_m)", align, options, " (C_m)" },    
                                                                      new Object[] {    tb_C_m_ID,     controlTypeNumberbox, "", align, options, "" }, 
-                                                                     new Object[]{ -100, group2ID, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
+                                                                     new Object[]{ -100, 100, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
             CreateControl(ref group2, ref lb_C_p, ref tb_C_p, new Object[] {    lb_C_p_ID,     controlType, " (C_p)", align, options, " (C_p)" },    
                                                                      new Object[] {  tb_C_p_ID,     controlTypeNumberbox, "", align, options, "" }, 
-                                                                     new Object[]{ -100, group2ID, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
-            // The upper bound is the value of tb_Epsilon_0_ID, so a_Tm accepts 0 to 10; K_f, K_V,
-            // K_NLE and a_TD use the same bound.
+                                                                     new Object[]{ -100, 100, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
+            // a_Tm accepts 0 to 10; K_f, K_V, K_NLE and a_TD use the same bound.
             CreateControl(ref group2, ref lb_a_Tm, ref tb_a_Tm, new Object[] {    lb_a_Tm_ID,    controlType, " (a_Tm)", align, options, " (a_Tm)" },    
                                                                      new Object[] {  tb_a_Tm_ID,     controlTypeNumberbox, "", align, options, "" }, 
-                                                                     new Object[]{ 0, tb_Epsilon_0_ID, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
+                                                                     new Object[]{ 0, 10, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
             CreateControl(ref group2, ref lb_a_Ttm, ref tb_a_Ttm, new Object[] {   lb_a_Ttm_ID,    controlType, " (a_Ttm)", align, options, " (a_Ttm)" },    
                                                                      new Object[] {  tb_a_Ttm_ID,     controlTypeNumberbox, "", align, options, "" }, 
-                                                                     new Object[]{ -100, group2ID, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
+                                                                     new Object[]{ -100, 100, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
             CreateControl(ref group2, ref lb_a_Ttp, ref tb_a_Ttp, new Object[] {   lb_a_Ttp_ID,    controlType, " (a_Ttp)", align, options, " (a_Ttp)" },    
                                                                      new Object[] { tb_a_Ttp_ID,     controlTypeNumberbox, "", align, options, "" }, 
-                                                                     new Object[]{ -100, group2ID, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
+                                                                     new Object[]{ -100, 100, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
             CreateControl(ref group2, ref lb_b_Ttm, ref tb_b_Ttm, new Object[] {    lb_b_Ttm_ID,    controlType, " (b_Ttm)", align, options, " (b_Ttm)" },    
                                                                      new Object[] {  tb_b_Ttm_ID,     controlTypeNumberbox, "", align, options, "" }, 
-                                                                     new Object[]{ -100, group2ID, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
+                                                                     new Object[]{ -100, 100, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
             CreateControl(ref group2, ref lb_b_Ttp, ref tb_b_Ttp, new Object[] {  lb_b_Ttp_ID,     controlType, " (b_Ttp)", align, options, " (b_Ttp)" },    
                                                                      new Object[] {  tb_b_Ttp_ID,     controlTypeNumberbox, "", align, options, "" }, 
-                                                                     new Object[]{ -100, group2ID, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
+                                                                     new Object[]{ -100, 100, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
             CreateControl(ref group2, ref lb_c_Ttm, ref tb_c_Ttm, new Object[] {   lb_c_Ttm_ID,    controlType, " (c_Ttm)", align, options, " (c_Ttm)" },    
                                                                      new Object[] {  tb_c_Ttm_ID,     controlTypeNumberbox, "", align, options, "" }, 
-                                                                     new Object[]{ -100, group2ID, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
+                                                                     new Object[]{ -100, 100, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
             CreateControl(ref group2, ref lb_c_Ttp, ref tb_c_Ttp, new Object[] {    lb_c_Ttp_ID,    controlType, " (c_Ttp)", align, options, " (c_Ttp)" },    
                                                                      new Object[] {  tb_c_Ttp_ID,     controlTypeNumberbox, "", align, options, "" }, 
-                                                                     new Object[]{ -100, group2ID, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
+                                                                     new Object[]{ -100, 100, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
 
             //Group3
             lb_festigkeit = (IPropertyManagerPageLabel)group3.AddControl(lb_festigkeit_ID, controlType, "Festigkeit", align, options, "");
@@ -670,16 +666,16 @@ namespace DraveTra.PWSimExtender
                                                                      new Object[] {  tb_j_G_ID,        controlTypeNumberbox, "", align, options, "Guss-Sicherheitsfaktor" }, null);
             CreateControl(ref group3, ref lb_K_f, ref tb_K_f, new Object[] {      lb_K_f_ID,        controlType, "Schätzwert der Kerbwirkungszahl (K_f)", align, options, "Schätzwert der Kerbwirkungszahl (K_f) - Tab. 4.3.1" },    
                                                                 new Object[] {  tb_K_f_ID,            controlTypeNumberbox, "", align, options, "Schätzwert der Kerbwirkungszahl" },
-                                                                new Object[]{ 0, tb_Epsilon_0_ID, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
+                                                                new Object[]{ 0, 10, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
             CreateControl(ref group3, ref lb_K_V, ref tb_K_V, new Object[] {      lb_K_V_ID,        controlType, "Randschichtfaktor (K_V)", align, options, "Randschichtfaktor (K_V) - Tab. 4.3.7" },    
                                                                 new Object[] {  tb_K_V_ID,            controlTypeNumberbox, "", align, options, "Randschichtfaktor"  },
-                                                                new Object[]{ 0, tb_Epsilon_0_ID, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
+                                                                new Object[]{ 0, 10, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
             CreateControl(ref group3, ref lb_K_S, ref tb_K_S, new Object[] {          lb_K_S_ID,    controlType, "Schutzschichtfaktor (K_S)", align, options, "Schutzschichtfaktor (K_S) - Diagramm 4.3-6" },    
                                                                 new Object[] {  tb_K_S_ID,            controlTypeNumberbox, "", align, options , "Schutzschichtfaktor" },
                                                                 new Object[]{ 0, 1, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
             CreateControl(ref group3, ref lb_K_NLE, ref tb_K_NLE, new Object[] {      lb_K_NLE_ID,    controlType, "GJL Faktor (K_NLE)", align, options, "GJL Faktor (K_NLE) - Tab. 4.3.8" },    
                                                                 new Object[] {  tb_K_NLE_ID,          controlTypeNumberbox, "", align, options, "GJL Faktor" },
-                                                                new Object[]{ 0, tb_Epsilon_0_ID, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
+                                                                new Object[]{ 0, 10, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
             CreateControl(ref group3, ref lb_R_z, ref tb_R_z, new Object[] {      lb_R_z_ID,      controlType, "Mittlere Rauheit der Oberfläche (R_z) in μm", align, options, "Mittlere Rauheit der Oberfläche (R_z) in μm" },    
                                                                 new Object[] {  tb_R_z_ID,            controlTypeNumberbox, "", align, options, "Mittlere Rauheit der Oberfläche (R_z) in μm" }, null);
             CreateControl(ref group3, ref lb_a_RSigma, ref tb_a_RSigma, new Object[] {   lb_a_RSigma_ID,controlType, "Konstante (aR_Sigma)", align, options, "Konstante (aR_Sigma) - Tab. 4.3.5" },    
@@ -716,7 +712,7 @@ namespace DraveTra.PWSimExtender
             }
             CreateControl(ref group3, ref lb_a_TD, ref tb_a_TD, new Object[] { lb_a_TD_ID, controlType, "Konstante (a_TD)", align, options, "Konstante (a_TD)" },
                                                                 new Object[] { tb_a_TD_ID, controlTypeNumberbox, "", align, options, "Konstante (a_TD)" },
-                                                                new Object[] { 0, tb_Epsilon_0_ID, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
+                                                                new Object[] { 0, 10, (int)swNumberboxUnitType_e.swNumberBox_UnitlessDouble, 0 });
         }
 
         
@@ -732,8 +728,7 @@ namespace DraveTra.PWSimExtender
             {
 
                 ModelDoc2 swModel = (ModelDoc2)iSwApp.ActiveDoc;
-                // The feature manager width is set to the value of tab1ID, which is 400.
-                swModel.SetFeatureManagerWidth(tab1ID);
+                swModel.SetFeatureManagerWidth(400);
 
                 //fill last calculation results combobox
                 string[] sLastCalculations = new string[pwFKM.arrLastCalculations.Count];

@@ -128,11 +128,11 @@ namespace DraveTra.PWSimExtender.Kernel
 
 
         // ------------------ member functions ------------------  
-        public void FindNearestNodeForSurfaceNode(object cwMesh, double Delta_S, object nS, ConcurrentDictionary<long, CNode> solidNodes, ConcurrentDictionary<long, CNode> dictSurfaceNodes, ConcurrentDictionary<long, CNode> dictInteriorNodes, ConcurrentDictionary<string, object[]> dictStressValues, ModelDoc2 swModel)
+        public void FindNearestNodeForSurfaceNode(object cwMesh, double Delta_S, object nodesSolid, ConcurrentDictionary<long, CNode> solidNodes, ConcurrentDictionary<long, CNode> dictSurfaceNodes, ConcurrentDictionary<long, CNode> dictInteriorNodes, ConcurrentDictionary<string, object[]> dictStressValues, ModelDoc2 swModel)
         {
-            // The normals array is cast here but never read below; only the node's precomputed
+            // The solid node list is cast here but never read below; only the node's precomputed
             // OffsetCoords drive the search.
-            object[] runtimeobject_nodenormals = (object[])nS;
+            object[] solidNodeList = (object[])nodesSolid;
 
             // loop over all surface nodes
             foreach (KeyValuePair<long, CNode> nodes in surfaceNodes)
@@ -142,13 +142,13 @@ namespace DraveTra.PWSimExtender.Kernel
                 CNode interiorNode = null;
 
                 // loop over all solid nodes
-                foreach (KeyValuePair<long, CNode> nodesSil in solidNodes)
+                foreach (KeyValuePair<long, CNode> solidNodePair in solidNodes)
                 {
-                    long sidNodeIndex = nodesSil.Key;
+                    long solidNodeIndex = solidNodePair.Key;
 
                     // A candidate must be a different node and must not be a surface node, so only
                     // interior nodes of the solid can become the nearest node.
-                    if (sidNodeIndex != surfaceNode.NodeIndex && !dictSurfaceNodes.ContainsKey(sidNodeIndex))
+                    if (solidNodeIndex != surfaceNode.NodeIndex && !dictSurfaceNodes.ContainsKey(solidNodeIndex))
                     {
                         // Each surface node can have several offset points, one per normal; the
                         // nearest interior node is taken over all of them.
@@ -156,7 +156,7 @@ namespace DraveTra.PWSimExtender.Kernel
                         {
                             // Coords builds a new array on each call, so this reads the
                             // candidate's position fresh on every pass.
-                            double[] interiorCoords = solidNodes[sidNodeIndex].Coords;
+                            double[] interiorCoords = solidNodes[solidNodeIndex].Coords;
 
                             double X_Int = interiorCoords[0];
                             double Y_Int = interiorCoords[1];
@@ -171,15 +171,15 @@ namespace DraveTra.PWSimExtender.Kernel
                             double deltaZ = Z_OFF - Z_Int;
                             // Straight-line distance from the offset point to the candidate.
                             // Example: offset (0,0,0) and node (3,4,0) give 5.
-                            double dvecLenght = Math.Sqrt(Math.Pow(deltaX, 2) + Math.Pow(deltaY, 2) + Math.Pow(deltaZ, 2));
+                            double dDistance = Math.Sqrt(Math.Pow(deltaX, 2) + Math.Pow(deltaY, 2) + Math.Pow(deltaZ, 2));
 
                             object[] stressValues = null;
 
                             // The stress lookup is keyed by the node index as a string. A missing
                             // key leaves stressValues null, and indexing it below throws.
-                            if (dictStressValues.ContainsKey(sidNodeIndex.ToString()))
+                            if (dictStressValues.ContainsKey(solidNodeIndex.ToString()))
                             {
-                                dictStressValues.TryGetValue(sidNodeIndex.ToString(), out stressValues);
+                                dictStressValues.TryGetValue(solidNodeIndex.ToString(), out stressValues);
                             }
 
 
@@ -190,7 +190,7 @@ namespace DraveTra.PWSimExtender.Kernel
                                 // Entries 7 to 10 of the stress row become P1, P2, P3 and von
                                 // Mises, in that order. A row with fewer than 11 entries throws.
                                 interiorNode = new CNode(
-                                                        sidNodeIndex,
+                                                        solidNodeIndex,
                                                         CNode.NodeTypes_e.INTERIOR,
                                                         X_Int,
                                                         Y_Int,
@@ -203,7 +203,7 @@ namespace DraveTra.PWSimExtender.Kernel
                                                         new CInteriorNodeData(
                                                                                 null,
                                                                                 surfaceNode.NodeIndex,
-                                                                                dvecLenght
+                                                                                dDistance
                                                                              )
                                                          );
                             }
@@ -211,10 +211,10 @@ namespace DraveTra.PWSimExtender.Kernel
                             {
                                 // Only a strictly shorter distance replaces the best, so on a tie
                                 // the first candidate found stays.
-                                if (dvecLenght < interiorNode.SurfaceNodeDistance)
+                                if (dDistance < interiorNode.SurfaceNodeDistance)
                                 {
                                     interiorNode = new CNode(
-                                                            sidNodeIndex,
+                                                            solidNodeIndex,
                                                             CNode.NodeTypes_e.INTERIOR,
                                                             X_Int,
                                                             Y_Int,
@@ -227,7 +227,7 @@ namespace DraveTra.PWSimExtender.Kernel
                                                             new CInteriorNodeData(
                                                                                     null,
                                                                                     surfaceNode.NodeIndex,
-                                                                                    dvecLenght
+                                                                                    dDistance
                                                                                  )
                                                             );
                                 }

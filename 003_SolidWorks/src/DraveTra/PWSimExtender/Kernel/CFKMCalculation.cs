@@ -595,7 +595,7 @@ namespace DraveTra.PWSimExtender.Kernel
         /// struct copies, so the d_eff clamp below does not reach the caller. The last ref
         /// parameter is never assigned; the field Ermuedung_NodeAuslastung is set directly instead.
         /// </summary>
-        private void Calc_ErmuedungAuslastung(CNode surfaceNode, CNode nearestInteriorNode, General_InputData generalInput, Auslastung_InputData auslastungInput, ref double Ermuedung_Auslastung, ref CNode Ermuedung_NodeAuslatung)
+        private void Calc_ErmuedungAuslastung(CNode surfaceNode, CNode nearestInteriorNode, General_InputData generalInput, Auslastung_InputData auslastungInput, ref double dMaxAuslastung, ref CNode maxAuslastungNode)
         {
             double sigmaAbs = surfaceNode.VonMises;
 
@@ -675,12 +675,10 @@ namespace DraveTra.PWSimExtender.Kernel
                             }
                             else
                             {
-                                // Both copies hold d_eff_n, so the denominator uses the reference
-                                // diameter for the Rm and Rp factors alike.
-                                double d_eff2 = generalInput.d_eff_n;
-                                double d_eff3 = generalInput.d_eff_n;
-                                cz_RmN = ( 1.0 - 0.7686 * generalInput.a_dm * Math.Log10(generalInput.d_eff / 7.5)) / (1.0 - 0.7686 * generalInput.a_dm * Math.Log10(d_eff2 / 7.5));
-                                cz_RpN = ( 1.0 - 0.7686 * generalInput.a_dp * Math.Log10(generalInput.d_eff / 7.5)) / (1.0 - 0.7686 * generalInput.a_dp * Math.Log10(d_eff3 / 7.5));
+                                // The denominator uses the reference diameter d_eff_n for the Rm and
+                                // Rp factors alike.
+                                cz_RmN = ( 1.0 - 0.7686 * generalInput.a_dm * Math.Log10(generalInput.d_eff / 7.5)) / (1.0 - 0.7686 * generalInput.a_dm * Math.Log10(generalInput.d_eff_n / 7.5));
+                                cz_RpN = ( 1.0 - 0.7686 * generalInput.a_dp * Math.Log10(generalInput.d_eff / 7.5)) / (1.0 - 0.7686 * generalInput.a_dp * Math.Log10(generalInput.d_eff_n / 7.5));
                             }
                         }
                         break;
@@ -1030,13 +1028,13 @@ namespace DraveTra.PWSimExtender.Kernel
             //v_MieseFKM
             double sigmaAVonMises = Math.Sqrt(0.5 * ((Math.Pow(sigmaASig1 - sigmaASig2, 2.0) + Math.Pow(sigmaASig2 - sigmaASig3, 2.0) + Math.Pow(sigmaASig3 - sigmaASig1, 2.0))));
             //sigmaASig
-            double _Ermuedung_Auslastung =  generalInput.q * sigmaASig_max + (1.0 - generalInput.q) * sigmaAVonMises;
+            double dNodeAuslastung =  generalInput.q * sigmaASig_max + (1.0 - generalInput.q) * sigmaAVonMises;
 
-            surfaceNode.Auslastung = _Ermuedung_Auslastung;
+            surfaceNode.Auslastung = dNodeAuslastung;
 
-            if (_Ermuedung_Auslastung > Ermuedung_Auslastung)
+            if (dNodeAuslastung > dMaxAuslastung)
             {
-                Ermuedung_Auslastung = _Ermuedung_Auslastung;
+                dMaxAuslastung = dNodeAuslastung;
                 Ermuedung_NodeAuslastung = surfaceNode;
             }
 
@@ -1044,10 +1042,9 @@ namespace DraveTra.PWSimExtender.Kernel
         /// <summary>
         /// Static utilisation of one surface node. The node's utilisation is stored on it; when it
         /// exceeds the running maximum, that maximum and its node are replaced. The struct inputs
-        /// are copies, so the K_A and d_eff overrides below stay local. The last ref parameter is
-        /// never assigned; the field Statisch_NodeAuslastung is set directly instead.
+        /// are copies, so the K_A and d_eff overrides below stay local.
         /// </summary>
-        private void Calc_StatischeAuslastung(CNode surfaceNode, General_InputData generalInput, AuslastungStatisch_InputData auslastungStatischInput, ref double Statisch_Auslastung, ref CNode Statisch_NodeAuslatung)
+        private void Calc_StatischeAuslastung(CNode surfaceNode, General_InputData generalInput, AuslastungStatisch_InputData auslastungStatischInput, ref double dMaxAuslastung, ref CNode maxAuslastungNode)
         {
             double sigmaAbs = surfaceNode.VonMises;
 
@@ -1135,10 +1132,8 @@ namespace DraveTra.PWSimExtender.Kernel
                         }
                         else
                         {
-                            double d_eff2 = generalInput.d_eff_n;
-                            double d_eff3 = generalInput.d_eff_n;
-                            cz_RmN = (1.0 - 0.7686 * generalInput.a_dm * Math.Log10(generalInput.d_eff / 7.5)) / (1-0.7686 * generalInput.a_dm * Math.Log10(d_eff2/7.5));
-                            cz_RpN = (1.0 - 0.7686 * generalInput.a_dp * Math.Log10(generalInput.d_eff / 7.5)) / (1-0.7686 * generalInput.a_dp * Math.Log10(d_eff3 / 7.5));
+                            cz_RmN = (1.0 - 0.7686 * generalInput.a_dm * Math.Log10(generalInput.d_eff / 7.5)) / (1-0.7686 * generalInput.a_dm * Math.Log10(generalInput.d_eff_n/7.5));
+                            cz_RpN = (1.0 - 0.7686 * generalInput.a_dp * Math.Log10(generalInput.d_eff / 7.5)) / (1-0.7686 * generalInput.a_dp * Math.Log10(generalInput.d_eff_n / 7.5));
                         }
                     }
                     break;
@@ -1378,13 +1373,13 @@ namespace DraveTra.PWSimExtender.Kernel
             // ----------------------------------------
             // Berechnung erfolgt mit der VonMises Spannung 
             // ----------------------------------------
-            double observed_su = sigma / (Nhk / zd);
+            double dNodeAuslastung = sigma / (Nhk / zd);
 
-            surfaceNode.Auslastung = observed_su;
-            if (observed_su > Statisch_Auslastung)
+            surfaceNode.Auslastung = dNodeAuslastung;
+            if (dNodeAuslastung > dMaxAuslastung)
             {
-                Statisch_Auslastung = observed_su;
-                Statisch_NodeAuslatung = surfaceNode;
+                dMaxAuslastung = dNodeAuslastung;
+                maxAuslastungNode = surfaceNode;
             }
         }
         #endregion Berechnung

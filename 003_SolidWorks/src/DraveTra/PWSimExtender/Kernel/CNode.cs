@@ -88,8 +88,7 @@ namespace DraveTra.PWSimExtender.Kernel
             {
                 // Returns a copy, so writing into the returned array does not move the node.
                 // Assign the whole array through the setter instead.
-                double[] pos = new double[] {x,y,z};
-                return pos;
+                return new double[] {x,y,z};
             }
             set
             {

@@ -80,7 +80,7 @@ namespace DraveTra.PWSimExtender.Kernel
                 return this.lic_valid;
             }
         }
-        private long num = -1L;
+        private long lMeshQueryResult = -1L;
         public CFKMCalculation cFKMCalc;
         public bool bInitialized = false;
         private ConcurrentDictionary<long, CNode> dictSurfaceNodes = new ConcurrentDictionary<long, CNode>();
@@ -392,7 +392,7 @@ namespace DraveTra.PWSimExtender.Kernel
                         foreach (Face2 f in cFKMCalc.selectedFaces)
                         {
                             int faceElementCount;
-                            object[] elementsOfFace = (object[])cwMesh.GetElementDataFromEntity((object)f, out faceElementCount);
+                            object[] elementsOfFace = (object[])cwMesh.GetElementDataFromEntity(f, out faceElementCount);
                             // The array grows once per face by the element count that face
                             // reports, so after the loop its length equals the sum of all face
                             // counts.
@@ -434,7 +434,7 @@ namespace DraveTra.PWSimExtender.Kernel
                     progress.Invoke((MethodInvoker) delegate { progress.Text = "Initialisierung - SW GetStress"; });
                     // Node stresses come back as one flat array with 12 values per node; the first
                     // value of each block is the node id.
-                    stressValuesForAllNodes = (object[])this.cwResults.GetStress(0, 1, null, 3, out iError);
+                    stressValuesForAllNodes = (object[])this.cwResults.GetStress(0, 1, null, (int)swsStrengthUnit_e.swsStrengthUnitNewtonPerSquareMillimeter, out iError);
                     if (progress.bw.CancellationPending)
                     {
                         bCancelled = true;
@@ -535,7 +535,7 @@ namespace DraveTra.PWSimExtender.Kernel
                 {
                     // Solid nodes are read with dDelta_S as the first argument, the same spacing
                     // used for the surface node offsets.
-                    this.num = this.cwMesh.GetSolidNodeList(this.cFKMCalc.auslastungInput.dDelta_S, 0, out nodesSolid);
+                    this.lMeshQueryResult = this.cwMesh.GetSolidNodeList(this.cFKMCalc.auslastungInput.dDelta_S, 0, out nodesSolid);
                     e.Result = true;
                 };
                 progress.ShowDialog();
@@ -618,7 +618,7 @@ namespace DraveTra.PWSimExtender.Kernel
 
             string sPfad = "";
             m_DraveTraLib.GetDataPath2("PWSimExtender", out sPfad);
-            int option = -1;
+            int iPlotError = -1;
             // Imported result plots are only created on SOLIDWORKS 2018 or later; older versions
             // skip the plots but still show the summary.
             if (this.GetSWXVersion(this.SwApp) >= 2018)
@@ -630,25 +630,25 @@ namespace DraveTra.PWSimExtender.Kernel
                         // folder under the data path, so an existing plot reference is always
                         // replaced.
                         if (this.cFKMCalc.cwStatischResultPlot == null)
-                            this.cFKMCalc.cwStatischResultPlot = cwStudy.CreateImportedResultsPlot(Path.Combine(sPfad, "Results", this.cFKMCalc.NameStatisch + ".csv"), (this.cFKMCalc.NameStatisch) ?? "", false, out option);
+                            this.cFKMCalc.cwStatischResultPlot = cwStudy.CreateImportedResultsPlot(Path.Combine(sPfad, "Results", this.cFKMCalc.NameStatisch + ".csv"), (this.cFKMCalc.NameStatisch) ?? "", false, out iPlotError);
                         else
-                            this.cFKMCalc.cwStatischResultPlot = cwStudy.CreateImportedResultsPlot(Path.Combine(sPfad, "Results", this.cFKMCalc.NameStatisch + ".csv"), (this.cFKMCalc.NameStatisch) ?? "", false, out option);
+                            this.cFKMCalc.cwStatischResultPlot = cwStudy.CreateImportedResultsPlot(Path.Combine(sPfad, "Results", this.cFKMCalc.NameStatisch + ".csv"), (this.cFKMCalc.NameStatisch) ?? "", false, out iPlotError);
                         break;
                     case CFKMCalculation.CalcMode_e.ERMUEDUNG:
                         if (this.cFKMCalc.cwErmuedungResultPlot == null)
-                            this.cFKMCalc.cwErmuedungResultPlot = cwStudy.CreateImportedResultsPlot(Path.Combine(sPfad, "Results", this.cFKMCalc.NameErmuedung + ".csv"), (this.cFKMCalc.NameErmuedung) ?? "", false, out option);
+                            this.cFKMCalc.cwErmuedungResultPlot = cwStudy.CreateImportedResultsPlot(Path.Combine(sPfad, "Results", this.cFKMCalc.NameErmuedung + ".csv"), (this.cFKMCalc.NameErmuedung) ?? "", false, out iPlotError);
                         else
-                            this.cFKMCalc.cwErmuedungResultPlot = cwStudy.CreateImportedResultsPlot(Path.Combine(sPfad, "Results", this.cFKMCalc.NameErmuedung + ".csv"), (this.cFKMCalc.NameErmuedung) ?? "", false, out option);
+                            this.cFKMCalc.cwErmuedungResultPlot = cwStudy.CreateImportedResultsPlot(Path.Combine(sPfad, "Results", this.cFKMCalc.NameErmuedung + ".csv"), (this.cFKMCalc.NameErmuedung) ?? "", false, out iPlotError);
                         break;
                     case CFKMCalculation.CalcMode_e.BEIDE:
                         if (this.cFKMCalc.cwStatischResultPlot == null)
-                            this.cFKMCalc.cwStatischResultPlot = cwStudy.CreateImportedResultsPlot(Path.Combine(sPfad, "Results", this.cFKMCalc.NameStatisch + ".csv"), (this.cFKMCalc.NameStatisch) ?? "", false, out option);
+                            this.cFKMCalc.cwStatischResultPlot = cwStudy.CreateImportedResultsPlot(Path.Combine(sPfad, "Results", this.cFKMCalc.NameStatisch + ".csv"), (this.cFKMCalc.NameStatisch) ?? "", false, out iPlotError);
                         else
-                            this.cFKMCalc.cwStatischResultPlot = cwStudy.CreateImportedResultsPlot(Path.Combine(sPfad, "Results", this.cFKMCalc.NameStatisch + ".csv"), (this.cFKMCalc.NameStatisch) ?? "", false, out option);
+                            this.cFKMCalc.cwStatischResultPlot = cwStudy.CreateImportedResultsPlot(Path.Combine(sPfad, "Results", this.cFKMCalc.NameStatisch + ".csv"), (this.cFKMCalc.NameStatisch) ?? "", false, out iPlotError);
                         if (this.cFKMCalc.cwErmuedungResultPlot == null)
-                            this.cFKMCalc.cwErmuedungResultPlot = cwStudy.CreateImportedResultsPlot(Path.Combine(sPfad, "Results", this.cFKMCalc.NameErmuedung + ".csv"), (this.cFKMCalc.NameErmuedung) ?? "", false, out option);
+                            this.cFKMCalc.cwErmuedungResultPlot = cwStudy.CreateImportedResultsPlot(Path.Combine(sPfad, "Results", this.cFKMCalc.NameErmuedung + ".csv"), (this.cFKMCalc.NameErmuedung) ?? "", false, out iPlotError);
                         else
-                            this.cFKMCalc.cwErmuedungResultPlot = cwStudy.CreateImportedResultsPlot(Path.Combine(sPfad, "Results", this.cFKMCalc.NameErmuedung + ".csv"), (this.cFKMCalc.NameErmuedung) ?? "", false, out option);
+                            this.cFKMCalc.cwErmuedungResultPlot = cwStudy.CreateImportedResultsPlot(Path.Combine(sPfad, "Results", this.cFKMCalc.NameErmuedung + ".csv"), (this.cFKMCalc.NameErmuedung) ?? "", false, out iPlotError);
                         break;
                 }
                 
@@ -768,9 +768,9 @@ namespace DraveTra.PWSimExtender.Kernel
                             { // add stress values for surface node
                                 ConcurrentDictionary<long, CNode> surfaceNodes  = elements[id].SurfaceNodes;
                                 ConcurrentDictionary<long, CNode> interiorNodes = elements[id].InteriorNodes;
-                                CNode rrr = this.AddNode(tensorValuesSurfaceElement, this.dictSurfaceNodesWithCorrespondingNormalVectors, this.nodesSurface_NumNormals, this.nodesSurface_NormalVecs, dictStressValues, ref surfaceNodes, ref interiorNodes);
-                                if(!solidNodes.ContainsKey(rrr.NodeIndex))
-                                    solidNodes.TryAdd(rrr.NodeIndex, rrr);
+                                CNode addedNode = this.AddNode(tensorValuesSurfaceElement, this.dictSurfaceNodesWithCorrespondingNormalVectors, this.nodesSurface_NumNormals, this.nodesSurface_NormalVecs, dictStressValues, ref surfaceNodes, ref interiorNodes);
+                                if(!solidNodes.ContainsKey(addedNode.NodeIndex))
+                                    solidNodes.TryAdd(addedNode.NodeIndex, addedNode);
                             }
                             else
                             {
@@ -786,11 +786,11 @@ namespace DraveTra.PWSimExtender.Kernel
                                 }
                                 ConcurrentDictionary<long, CNode> surfaceNodes  = new ConcurrentDictionary<long, CNode>();
                                 ConcurrentDictionary<long, CNode> interiorNodes = new ConcurrentDictionary<long, CNode>();
-                                CNode rrr = this.AddNode(tensorValuesSurfaceElement, this.dictSurfaceNodesWithCorrespondingNormalVectors, this.nodesSurface_NumNormals, this.nodesSurface_NormalVecs, dictStressValues, ref surfaceNodes, ref interiorNodes);
-                                if (!solidNodes.ContainsKey(rrr.NodeIndex))
-                                    solidNodes.TryAdd(rrr.NodeIndex, rrr);
-                                CElement demo = new CElement(id, CElement.ElementTypes_e.SURFACE, meshtype, surfaceNodes, interiorNodes);
-                                if (!elements.TryAdd(id, demo))
+                                CNode addedNode = this.AddNode(tensorValuesSurfaceElement, this.dictSurfaceNodesWithCorrespondingNormalVectors, this.nodesSurface_NumNormals, this.nodesSurface_NormalVecs, dictStressValues, ref surfaceNodes, ref interiorNodes);
+                                if (!solidNodes.ContainsKey(addedNode.NodeIndex))
+                                    solidNodes.TryAdd(addedNode.NodeIndex, addedNode);
+                                CElement newElement = new CElement(id, CElement.ElementTypes_e.SURFACE, meshtype, surfaceNodes, interiorNodes);
+                                if (!elements.TryAdd(id, newElement))
                                 {
                                     foreach (var n in surfaceNodes) elements[id].SurfaceNodes.TryAdd(n.Key, n.Value);
                                     foreach (var n in interiorNodes) elements[id].InteriorNodes.TryAdd(n.Key, n.Value);
@@ -851,7 +851,7 @@ namespace DraveTra.PWSimExtender.Kernel
             if (oSWApp == null)
                 return -1;
             string[] SWRevA = oSWApp.RevisionNumber().Split('.');
-            return (Convert.ToInt16((object)SWRevA[0]) + 1992);
+            return (Convert.ToInt16(SWRevA[0]) + 1992);
         }
 
 
@@ -859,17 +859,16 @@ namespace DraveTra.PWSimExtender.Kernel
         {
             // Fills elementsSurface with every solid element, as the flat list the tensor query
             // expects.
-            this.num = this.cwMesh.GetSolidElementList(0.0, 0, out this.elementsSurface);
+            this.lMeshQueryResult = this.cwMesh.GetSolidElementList(0.0, 0, out this.elementsSurface);
         }
 
         public void GetSurfaceNodesAndNormals()
         {
-            this.num = this.cwMesh.GetSurfaceNodesAndNormals(out this.nodesSurface, out this.nodesSurface_NumNormals, out this.nodesSurface_NormalVecs);
+            this.lMeshQueryResult = this.cwMesh.GetSurfaceNodesAndNormals(out this.nodesSurface, out this.nodesSurface_NumNormals, out this.nodesSurface_NormalVecs);
         }
 
         public void GetNodesWithCorrespondingNormalVectors()
         {
-            this.dictSurfaceNodesWithCorrespondingNormalVectors = new ConcurrentDictionary<long, object[]>();
             this.dictSurfaceNodesWithCorrespondingNormalVectors = GetNodesWithCorrespondingNormalVectors(this.nodesSurface, this.nodesSurface_NumNormals, this.nodesSurface_NormalVecs);
         }
 
@@ -878,7 +877,7 @@ namespace DraveTra.PWSimExtender.Kernel
             int iError = -1;
             // Tensor values are requested for elementsSurface, so one of the element-list steps
             // must have filled it first.
-            tensorValuesSurfaceElements = cwResults.GetStressTensorValuesForAllNodesOfElement(this.elementsSurface, 3, 1, out iError);
+            tensorValuesSurfaceElements = cwResults.GetStressTensorValuesForAllNodesOfElement(this.elementsSurface, (int)swsStrengthUnit_e.swsStrengthUnitNewtonPerSquareMillimeter, 1, out iError);
             if (iError != (int)swsResultsError_e.swsResultsErrorSuccessful)
                 return false;
             return true;
@@ -903,10 +902,7 @@ namespace DraveTra.PWSimExtender.Kernel
                 object[] o = new object[(int)numNormalsArray[i]];
                 for (int j = 0; j < (int)numNormalsArray[i]; j++)
                 {
-                    var v0 = v;
-                    var v1 = v + 1;
-                    var v2 = v + 2;
-                    o[j] = new double[] { (double)normalVectorsArray[v0], (double)normalVectorsArray[v1], (double)normalVectorsArray[v2] };
+                    o[j] = new double[] { (double)normalVectorsArray[v], (double)normalVectorsArray[v + 1], (double)normalVectorsArray[v + 2] };
                     v += 3;
                 }
                 // Node ids are cast to int before being widened to the long key, so ids past int
@@ -934,21 +930,21 @@ namespace DraveTra.PWSimExtender.Kernel
                 #region Knoten ist Oberflächen-Knoten
                 double x = 0.0, ycoord = 0.0, zcoord = 0.0;
                 this.cwMesh.GetNodeLocation((int)node_id, out x, out ycoord, out zcoord);
-                var normals = new double[6];
-                normals[0]  = Convert.ToDouble(a[3]);
-                normals[1]  = Convert.ToDouble(a[4]);
-                normals[2]  = Convert.ToDouble(a[5]);
-                normals[3]  = Convert.ToDouble(a[6]);
-                normals[4]  = Convert.ToDouble(a[7]);
-                normals[5]  = Convert.ToDouble(a[8]);
+                var tensorValues = new double[6];
+                tensorValues[0]  = Convert.ToDouble(a[3]);
+                tensorValues[1]  = Convert.ToDouble(a[4]);
+                tensorValues[2]  = Convert.ToDouble(a[5]);
+                tensorValues[3]  = Convert.ToDouble(a[6]);
+                tensorValues[4]  = Convert.ToDouble(a[7]);
+                tensorValues[5]  = Convert.ToDouble(a[8]);
 
-                SurfaceNodesWithNormalVectors.TryGetValue(node_id, out object[] nnn);
-                CNode node = new CNode((long)node_id, CNode.NodeTypes_e.SURFACE, x, ycoord, zcoord,
+                SurfaceNodesWithNormalVectors.TryGetValue(node_id, out object[] normalVectors);
+                CNode node = new CNode(node_id, CNode.NodeTypes_e.SURFACE, x, ycoord, zcoord,
                                                          Convert.ToDouble(val[7]),     // S_1
                                                          Convert.ToDouble(val[8]),     // S_2
                                                          Convert.ToDouble(val[9]),     // S_3
                                                          Convert.ToDouble(val[10]),     // S_Mises
-                                                         new CSurfaceNodeData(normals, nnn));
+                                                         new CSurfaceNodeData(tensorValues, normalVectors));
                 // The class-wide dictionary keeps the first node object built for an id, while
                 // each element still gets its own object for the same node.
                 if (!this.dictSurfaceNodes.ContainsKey(node_id))
@@ -966,20 +962,20 @@ namespace DraveTra.PWSimExtender.Kernel
                 #region Knoten ist Volumen-Knoten (führt evtl dazu, dass Auslastung=0)
                 double x = 0.0, y = 0.0, z = 0.0;
                 this.cwMesh.GetNodeLocation((int)node_id, out x, out y, out z);
-                double[] normals = new double[6];
-                normals[0] = Convert.ToDouble(a[3]);
-                normals[1] = Convert.ToDouble(a[4]);
-                normals[2] = Convert.ToDouble(a[5]);
-                normals[3] = Convert.ToDouble(a[6]);
-                normals[4] = Convert.ToDouble(a[7]);
-                normals[5] = Convert.ToDouble(a[8]);
+                double[] tensorValues = new double[6];
+                tensorValues[0] = Convert.ToDouble(a[3]);
+                tensorValues[1] = Convert.ToDouble(a[4]);
+                tensorValues[2] = Convert.ToDouble(a[5]);
+                tensorValues[3] = Convert.ToDouble(a[6]);
+                tensorValues[4] = Convert.ToDouble(a[7]);
+                tensorValues[5] = Convert.ToDouble(a[8]);
                 CNode node = new CNode(node_id, CNode.NodeTypes_e.INTERIOR, x, y, z,
                                                         Convert.ToDouble(val[7]),     // S_1
                                                         Convert.ToDouble(val[8]),     // S_2
                                                         Convert.ToDouble(val[9]),     // S_3
                                                         Convert.ToDouble(val[10]),     // S_Mises
                                                         null,
-                                                        new CInteriorNodeData(normals, -1, -1.0));
+                                                        new CInteriorNodeData(tensorValues, -1, -1.0));
                 if (!this.dictInteriorNodes.ContainsKey(node_id))
                     this.dictInteriorNodes.TryAdd(node_id, node);
                 interiorNodes.TryAdd(node_id, node);
