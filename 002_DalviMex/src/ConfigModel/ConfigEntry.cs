@@ -31,7 +31,7 @@ namespace ConfigModel
         /// The first argument is stored as the key and the second as the section. The value is
         /// decoded in place, and its detected kind is stored next to it.
         /// </summary>
-        public ConfigEntry(String group, String entry, String value, String timeDatee)
+        public ConfigEntry(String group, String entry, String value, String format)
         {
             this.rawKey = group.Trim();
             //go through the key stuff and extract
@@ -43,7 +43,7 @@ namespace ConfigModel
 
             //do the value stuff and extract
             string valmod = this.value;
-            this.valueKind = ParseValue(ref valmod, timeDatee);
+            this.valueKind = ParseValue(ref valmod, format);
             this.value = valmod;
         }
 
@@ -144,7 +144,7 @@ namespace ConfigModel
         /// Strips a fixed-length marker and returns the kind. Branch order matters wherever one
         /// marker is the start of another. Anything unrecognised is unescaped as a quoted string.
         /// </summary>
-        private String ParseValue(ref String text, String timeDatee)
+        private String ParseValue(ref String text, String format)
         {
             if (text.StartsWith(ResourceStrings.StringLookup.GetString(686)))
             {
@@ -165,19 +165,19 @@ namespace ConfigModel
             else if (text.StartsWith(ResourceStrings.StringLookup.GetString(846)))
             {
                 text = CleanHexText(text.Substring(7));
-                text = DecodeHexText(text.Split(','), timeDatee);
+                text = DecodeHexText(text.Split(','), format);
                 return ResourceStrings.StringLookup.GetString(864);
             }
             else if (text.StartsWith(ResourceStrings.StringLookup.GetString(892)))
             {
                 text = CleanHexText(text.Substring(7));
-                text = DecodeHexText(text.Split(','), timeDatee);
+                text = DecodeHexText(text.Split(','), format);
                 return ResourceStrings.StringLookup.GetString(910);
             }
             else if (text.StartsWith(ResourceStrings.StringLookup.GetString(930)))
             {
                 text = CleanHexText(text.Substring(7));
-                text = DecodeHexText(text.Split(','), timeDatee);
+                text = DecodeHexText(text.Split(','), format);
                 return ResourceStrings.StringLookup.GetString(948);
             }
             else if (text.StartsWith(ResourceStrings.StringLookup.GetString(978)))
@@ -262,8 +262,7 @@ namespace ConfigModel
 
         private String CleanHexText(String text)
         {
-            String cleaned = Regex.Replace(text, ResourceStrings.StringLookup.GetString(1208), String.Empty);
-            return cleaned;
+            return Regex.Replace(text, ResourceStrings.StringLookup.GetString(1208), String.Empty);
         }
 
         /// <summary>
@@ -272,14 +271,14 @@ namespace ConfigModel
         /// one character. Both loops skip the trailing parts: the last two in the paired form and
         /// the last one in the other.
         /// </summary>
-        private String DecodeHexText(String[] hexParts, String timeDatee)
+        private String DecodeHexText(String[] hexParts, String format)
         {
 
             if (hexParts.Length > 1)
             {
                 StringBuilder builder = new StringBuilder();
                 //build
-                if (timeDatee == ResourceStrings.StringLookup.GetString(0))
+                if (format == ResourceStrings.StringLookup.GetString(0))
                 {
                     // The loop bound is Length - 2, so an odd count of parts never reads past the
                     // end of the array.

@@ -60,7 +60,7 @@ namespace ConfigParsing
         /// </summary>
         public void Load()
         {
-            Dictionary<String, Dictionary<String, String>> dictTitleToHeader = null;
+            Dictionary<String, Dictionary<String, String>> dictSectionToEntries = null;
 
             if (File.Exists(this.filePath))
             {
@@ -75,16 +75,16 @@ namespace ConfigParsing
                 {
                     // fileText must be set before this call, because ParseSections and
                     // DetectFormat both read that field.
-                    dictTitleToHeader = ParseSections();
+                    dictSectionToEntries = ParseSections();
                 }
                 catch (Exception e1)
                 {
                     throw new Exception(ResourceStrings.StringLookup.GetString(12),e1);
                 }
 
-                if (dictTitleToHeader == null) { throw new Exception(ResourceStrings.StringLookup.GetString(62)); }
+                if (dictSectionToEntries == null) { throw new Exception(ResourceStrings.StringLookup.GetString(62)); }
                 //build structure
-                foreach (KeyValuePair<String, Dictionary<String, String>> section in dictTitleToHeader)
+                foreach (KeyValuePair<String, Dictionary<String, String>> section in dictSectionToEntries)
                 {
                     //header title
                     Dictionary<String, ConfigEntry> entries = new Dictionary<String, ConfigEntry>();

@@ -26,8 +26,8 @@ namespace DalviMex
         {
             ((System.ComponentModel.ISupportInitialize)(this)).BeginInit();
             this.SuspendLayout();
-            this.MouseLeave += new System.EventHandler(this.cPictureBox_MouseLeave);
-            this.MouseHover += new System.EventHandler(this.cPictureBox_MouseHover);
+            this.MouseLeave += new System.EventHandler(this.CustomImageButton_MouseLeave);
+            this.MouseHover += new System.EventHandler(this.CustomImageButton_MouseHover);
             ((System.ComponentModel.ISupportInitialize)(this)).EndInit();
             this.ResumeLayout(false);
         }

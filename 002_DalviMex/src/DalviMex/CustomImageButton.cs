@@ -33,13 +33,13 @@ namespace DalviMex
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
-        private void cPictureBox_MouseHover(object sender, EventArgs e)
+        private void CustomImageButton_MouseHover(object sender, EventArgs e)
         {
             this.Image = hoverImage;
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
-        private void cPictureBox_MouseLeave(object sender, EventArgs e)
+        private void CustomImageButton_MouseLeave(object sender, EventArgs e)
         {
             this.Image = normalImage;
         }

@@ -8,6 +8,7 @@ using System.Collections.Generic;
 using System.Runtime.InteropServices;
 using System.Runtime.CompilerServices;
 using SolidWorks.Interop.sldworks;
+using SolidWorks.Interop.swconst;
 using Microsoft.Win32;
 using System.Linq;
 using IniParsing;
@@ -626,7 +627,7 @@ namespace DalviMex
             // 2018, version 2015 is allowed but 2014 is not.
             if ((iSWVersion > iMaxVersion) || (iSWVersion < (iMinVersion - 3)))
             {
-                oErr = new object[6] { "Product version not allowed", string.Format("Only {0} versions {1}-{2} supported!", sNameProduct, iMinVersion, iMaxVersion), iMinVersion, iMaxVersion, 4, 2 };
+                oErr = new object[6] { "Product version not allowed", string.Format("Only {0} versions {1}-{2} supported!", sNameProduct, iMinVersion, iMaxVersion), iMinVersion, iMaxVersion, (int)swMessageBoxIcon_e.swMbStop, (int)swMessageBoxBtn_e.swMbOk };
                 if (!silent)
                 {
                     if (oErr != null) oSWApp.SendMsgToUser2((string)oErr[1], (int)oErr[4], (int)oErr[5]);
@@ -634,7 +635,7 @@ namespace DalviMex
                 return false;
             }
 
-            oErr = new object[6] { "Product version not tested: " + sNameProduct, string.Format("Only {0} versions {1}-{2} guaranteed by Vendor Support!", sNameProduct, iMinVersion, iMaxVersion), iMinVersion, iMaxVersion, 2, 2 };
+            oErr = new object[6] { "Product version not tested: " + sNameProduct, string.Format("Only {0} versions {1}-{2} guaranteed by Vendor Support!", sNameProduct, iMinVersion, iMaxVersion), iMinVersion, iMaxVersion, (int)swMessageBoxIcon_e.swMbInformation, (int)swMessageBoxBtn_e.swMbOk };
             if (!silent)
             {
                 bool bSkipVersionCheck = false;
@@ -1028,7 +1029,7 @@ namespace DalviMex
                 }
                 catch (System.Exception e)
                 {
-                    MessageBox.Show("Connection into global registry Software\\WellaLia has failed because of the following reason:\n" + e.Message.ToString());
+                    MessageBox.Show("Connection into global registry Software\\WellaLia has failed because of the following reason:\n" + e.Message);
                     return false;
                 }
             }
@@ -1075,7 +1076,7 @@ namespace DalviMex
                 }
                 catch (System.Exception e)
                 {
-                    MessageBox.Show("Connection into global registry Software\\SolidLine has failed because of the following reason:\n" + e.Message.ToString());
+                    MessageBox.Show("Connection into global registry Software\\SolidLine has failed because of the following reason:\n" + e.Message);
                     return false;
                 }
             }
@@ -1101,8 +1102,7 @@ namespace DalviMex
                 {
                     try
                     {
-                        dynamic swAddinObj = swAddInObj;
-                        swAddinObj.bReloadSplashScreen = true;
+                        ((dynamic)swAddInObj).bReloadSplashScreen = true;
                         return true;
                     }
                     catch (Exception)
@@ -2486,7 +2486,7 @@ namespace DalviMex
                 iSelectedMajor = versions.Aggregate((prev, next) => iMajorVersion >= prev.Major && iMajorVersion < next.Major ? prev : next).Major;
                 // Only rows for the chosen Major and the given year are used. With no rows, sp
                 // stays "restricted".
-                VersionData[] data = versions.Cast<VersionData>().Where(item => item.Major == iSelectedMajor && item.Year == iYear).ToArray();
+                VersionData[] data = versions.Where(item => item.Major == iSelectedMajor && item.Year == iYear).ToArray();
 
                 // Picks the row whose day starts the interval holding iDay, and the last row is
                 // open-ended. For example, 12000 with "2019/200" gives "2" (115 to 226). "2019/40"
@@ -2500,12 +2500,12 @@ namespace DalviMex
 
                         if (iDay >= curItem.Day && iDay < nextItem.Day)
                         {
-                            sp = curItem.ServicePack.ToString();
+                            sp = curItem.ServicePack;
                         }
                     }
                     else if (iDay >= curItem.Day)
                     {
-                        sp = curItem.ServicePack.ToString();
+                        sp = curItem.ServicePack;
                     }
                     else if (iDay < data[0].Day)
                     {

@@ -45,11 +45,11 @@ namespace DalviMex
         /// Occured when this <see cref="Form"/> has been loaded:
         /// - called from <see cref="Form"/>-derived class.
         /// </summary>
-        /// <param name="a"></param>
-        /// <param name="b"></param>
-        private void FormIniDialog_Load(object a, EventArgs b)
+        /// <param name="sender"></param>
+        /// <param name="e"></param>
+        private void FormIniDialog_Load(object sender, EventArgs e)
         {
-            //Bug-fix: wrong resource id was given to constructor of this class, we'll close it gracefully here if it happened:
+            //If a missing file was given to the constructor of this class, we'll close it gracefully here:
             if (!File.Exists(pathIni))
             {
                 // Closing from Load ends the dialog before it is shown. The same happens for a
@@ -66,19 +66,19 @@ namespace DalviMex
             pathLabel.Text = "Настройки (авто-сохраняемый файл) " + pathIni;
             //Our IniParser will load raw source here, and Ini file will be recreated properly,
             //according to an implicit Ini file specification...
-            FileIniDataParser fileIniData = new FileIniDataParser();
+            FileIniDataParser iniParser = new FileIniDataParser();
             // An empty spacer writes keys back as "key=value" with no spaces around the equals
             // sign.
-            fileIniData.Parser.Configuration.AssigmentSpacer = "";
+            iniParser.Parser.Configuration.AssigmentSpacer = "";
             // The first group is greedy, so only the text from the last semicolon on a line is
             // taken as a comment; anything before it stays part of the value.
-            fileIniData.Parser.Configuration.CommentRegex = new System.Text.RegularExpressions.Regex("^(.*)(;.*)");
+            iniParser.Parser.Configuration.CommentRegex = new System.Text.RegularExpressions.Regex("^(.*)(;.*)");
             // The file is read as UTF-8 and written back the same way on save, so the encoding of
             // non-ASCII text is kept.
-            ini = fileIniData.ReadFile(pathIni, Encoding.UTF8);
+            ini = iniParser.ReadFile(pathIni, Encoding.UTF8);
             //Those values here should not be changed in any way - we'll rewrite them later:
-            Dictionary<string, object> keyData = new Dictionary<string, object>();
-            Dictionary<string, Type> keyData2 = new Dictionary<string, Type>();
+            Dictionary<string, object> keyValues = new Dictionary<string, object>();
+            Dictionary<string, Type> keyTypes = new Dictionary<string, Type>();
             //Here we will hold file's contents and understand which type for each
             //value should be correctly set:
             foreach (SectionData section in ini.Sections)
@@ -92,7 +92,7 @@ namespace DalviMex
                     //The other checkpoint is here:
                     //In our 1st version, we would not allow editing of duplicated
                     //keys - this kind of checkpoint is skipped by <see cref="PropertyGrid"/>.
-                    if (!keyData.ContainsKey(key.KeyName))
+                    if (!keyValues.ContainsKey(key.KeyName))
                     {
                         //We checking both predominant value types of Ini-file (among others):
                         //No-symbol cased <bool> or <string>:
@@ -105,28 +105,28 @@ namespace DalviMex
                             // Grid properties are keyed as "section|key", and the loops below and
                             // the change handler split that name on '|'. For example, section
                             // "Main" and key "Debug" give "Main|Debug".
-                            keyData[section.SectionName + "|" + key.KeyName] = value;
+                            keyValues[section.SectionName + "|" + key.KeyName] = value;
                             // This type table is what makes the grid show a checkbox for bool
                             // entries and a text box for everything else.
-                            keyData2[section.SectionName + "|" + key.KeyName] = typeof(bool);
+                            keyTypes[section.SectionName + "|" + key.KeyName] = typeof(bool);
                         }
                         else
                         {
                             // A value of "?" (surrounding spaces ignored) is shown as an empty
                             // string. This changes only what the grid shows; the file keeps "?"
                             // unless the user edits the value.
-                            keyData[section.SectionName + "|" + key.KeyName] = key.Value.ToString().Trim() == "?" ? "" : key.Value;
-                            keyData2[section.SectionName + "|" + key.KeyName] = typeof(string);
+                            keyValues[section.SectionName + "|" + key.KeyName] = key.Value.Trim() == "?" ? "" : key.Value;
+                            keyTypes[section.SectionName + "|" + key.KeyName] = typeof(string);
                         }
                     }
                 }
             }
 
             //Here is the object, which will be used as a reference when a represented Ini-file was changed:
-            var data = DynamicDescriptor.CreateFromDictionary(keyData, keyData2);
+            var data = DynamicDescriptor.CreateFromDictionary(keyValues, keyTypes);
             //Preparing our contents to be shown by <see cref="PropertyGrid"/> (adding comments for each property, for instance):
             DynamicTypeDescriptor dt = (DynamicTypeDescriptor)data;
-            foreach (string sectionKeyName in keyData.Keys)
+            foreach (string sectionKeyName in keyValues.Keys)
             {
                 // Index 0 is the section, used as the grid category. Index 1 is the key, used as
                 // the visible name.
@@ -138,19 +138,19 @@ namespace DalviMex
                 dt.GetDynamicProperty(sectionKeyName).SetReadOnly(false);
 
                 //Some hints are added here for our grid to enrich Ini-dialog window:
-                SectionData section1 = ini.Sections.Where(x => x.SectionName.Equals(sectionKeyNameSplit[0])).FirstOrDefault();
-                if (section1 != null)
+                SectionData iniSection = ini.Sections.Where(x => x.SectionName.Equals(sectionKeyNameSplit[0])).FirstOrDefault();
+                if (iniSection != null)
                 {
-                    KeyData key1 = section1.Keys.Where(x => x.KeyName.Equals(sectionKeyNameSplit[1])).FirstOrDefault();
-                    if (key1 != null)
+                    KeyData iniKey = iniSection.Keys.Where(x => x.KeyName.Equals(sectionKeyNameSplit[1])).FirstOrDefault();
+                    if (iniKey != null)
                     {
                         // The key's comment lines become the grid description, joined with
                         // newlines.
-                        if (key1.Comments.Count > 0)
-                            dt.GetDynamicProperty(sectionKeyName).SetDescription(string.Join(System.Environment.NewLine, key1.Comments));
+                        if (iniKey.Comments.Count > 0)
+                            dt.GetDynamicProperty(sectionKeyName).SetDescription(string.Join(System.Environment.NewLine, iniKey.Comments));
                     }
                 }
-            } //end of foreach(string sectionKeyName in keyData.Keys)
+            } //end of foreach(string sectionKeyName in keyValues.Keys)
             // The grid is bound only after every property has its category, name and description,
             // so it first appears already grouped.
             propertyGrid1.SelectedObject = dt;
@@ -169,20 +169,20 @@ namespace DalviMex
             SectionData section = ini.Sections.Where(x => x.SectionName.Equals(sectionKeyName[0])).FirstOrDefault();
             if (section != null)
             {
-                KeyData duplKey = section.Keys.Where(x => x.KeyName.Equals(sectionKeyName[1])).FirstOrDefault();
+                KeyData key = section.Keys.Where(x => x.KeyName.Equals(sectionKeyName[1])).FirstOrDefault();
                 // Edits go straight into the parsed data held in memory, and nothing is written
                 // until Save. A bool is stored with its ToString form, so the file gets "True" or
                 // "False".
-                if (duplKey != null) duplKey.Value = e.ChangedItem.Value.ToString();
+                if (key != null) key.Value = e.ChangedItem.Value.ToString();
             }
         }
 
         /// <summary>
         /// Just close this <see cref="Form"/> with no changes.
         /// </summary>
-        /// <param name="a"></param>
-        /// <param name="b"></param>
-        private void buttonClose_Click(object a, EventArgs b)
+        /// <param name="sender"></param>
+        /// <param name="e"></param>
+        private void buttonClose_Click(object sender, EventArgs e)
         {
             this.Close();
         }
@@ -190,16 +190,16 @@ namespace DalviMex
         /// <summary>
         /// Apply all changes to a file.
         /// </summary>
-        /// <param name="a"></param>
-        /// <param name="b"></param>
-        private void buttonSave_Click(object a, EventArgs b)
+        /// <param name="sender"></param>
+        /// <param name="e"></param>
+        private void buttonSave_Click(object sender, EventArgs e)
         {
             try
             {
-                FileIniDataParser fileIniData = new FileIniDataParser();
+                FileIniDataParser iniParser = new FileIniDataParser();
                 // The whole in-memory data is written back, including hidden "+" keys and
                 // comments, because they were never removed from it.
-                fileIniData.WriteFile(pathIni, ini, Encoding.UTF8);
+                iniParser.WriteFile(pathIni, ini, Encoding.UTF8);
             }
             catch (Exception ex)
             {

@@ -51,7 +51,7 @@ namespace DalviMex
         public double[] offset;
 
         [System.Runtime.InteropServices.DllImport("User32.dll")]
-        private static extern short GetKeyState(int sKey);
+        private static extern short GetKeyState(int nVirtKey);
 
         #endregion
 
@@ -140,7 +140,7 @@ namespace DalviMex
                 if (m_swSketchBInst != null)
                 {
                     //press escape key to cancel dragging
-                    if (IsPressed(0x1B) == true) //VK_ESCAPE == 0x1B
+                    if (IsPressed((int)Keys.Escape) == true)
                     {
                         // The block must be the only selected item before deleting, because
                         // DeleteSelection2 removes whatever is selected; selecting with append
@@ -182,15 +182,15 @@ namespace DalviMex
                                 // Ratio of the first view's scale, for example a 1:2 view gives 2
                                 // / 1 = 2.0. The value is computed but not used in the position
                                 // below; ToModelCoordinates does its own scaling.
-                                var num = (double)(PlacementScale[1] / PlacementScale[0]);
+                                var scaleRatio = (double)(PlacementScale[1] / PlacementScale[0]);
 
                                 var swMathTrans = (swModel.ActiveView as SolidWorks.Interop.sldworks.ModelView).Transform;
                                 var oMathPoint = (m_swXApp.GetMathUtility() as SolidWorks.Interop.sldworks.MathUtility).CreatePoint((new double[3] { x, y, 0 })) as SolidWorks.Interop.sldworks.MathPoint;
                                 // The view transform maps model space to screen space, so its
                                 // inverse takes screen pixels back to model coordinates.
-                                SolidWorks.Interop.sldworks.MathPoint newMathTrans = oMathPoint.MultiplyTransform(swMathTrans.Inverse());  //MathPoint to ModelDoc Coordinates Transform. See Knowledge base Article ID: S-001812
+                                SolidWorks.Interop.sldworks.MathPoint modelMathPoint = oMathPoint.MultiplyTransform(swMathTrans.Inverse());  //MathPoint to ModelDoc Coordinates Transform. See Knowledge base Article ID: S-001812
 
-                                var modelCoord = ToModelCoordinates(newMathTrans);
+                                var modelCoord = ToModelCoordinates(modelMathPoint);
 
                                 // The offset is added after unscaling, so it is in model units and
                                 // keeps the block's insertion point at a fixed distance from the
@@ -216,7 +216,7 @@ namespace DalviMex
                 if (m_swDnAnnotation != null)
                 {
                     //press escape key to cancel dragging
-                    if (IsPressed(0x1B) == true) //VK_ESCAPE == 0x1B
+                    if (IsPressed((int)Keys.Escape) == true)
                     {
                         // Select3 with append false makes the note or symbol the only selected
                         // item, so DeleteSelection2 removes just that annotation.
@@ -245,7 +245,7 @@ namespace DalviMex
                                 //get scale factor
                                 var swView = (SolidWorks.Interop.sldworks.View)swDrawing.GetFirstView();
                                 dynamic PlacementScale = swView.ScaleRatio;
-                                var num = (double)(PlacementScale[1] / PlacementScale[0]);
+                                var scaleRatio = (double)(PlacementScale[1] / PlacementScale[0]);
 
                                 var swMathTrans = swModelView.Transform;
                                 SolidWorks.Interop.sldworks.MathPoint oMathPoint = swMathUtil.CreatePoint((new double[3] { x, y, 0 }));
@@ -277,7 +277,7 @@ namespace DalviMex
                 if (m_swTblAnnotation != null)
                 {
                     //press escape key to cancel dragging
-                    if (IsPressed(0x1B) == true) //VK_ESCAPE == 0x1B
+                    if (IsPressed((int)Keys.Escape) == true)
                     {
                         // Same selection-then-delete order as for notes, so only the table is
                         // removed on Escape.
@@ -300,13 +300,13 @@ namespace DalviMex
                             if (swModel.GetType() == (int)swDocumentTypes_e.swDocDRAWING)
                             {
                                 var swMathUtil = m_swXApp.GetMathUtility() as SolidWorks.Interop.sldworks.MathUtility;
-                                var swView = (SolidWorks.Interop.sldworks.ModelView)swModel.ActiveView as SolidWorks.Interop.sldworks.ModelView;
-                                var swMathTrans = (swView as SolidWorks.Interop.sldworks.ModelView).Transform;
+                                var swView = (SolidWorks.Interop.sldworks.ModelView)swModel.ActiveView;
+                                var swMathTrans = swView.Transform;
                                 SolidWorks.Interop.sldworks.MathPoint oMathPoint = swMathUtil.CreatePoint((new double[3] { x, y, 0 }));
-                                SolidWorks.Interop.sldworks.MathPoint newMathTrans = oMathPoint.MultiplyTransform(swMathTrans.Inverse()); //MathPoint to ModelDoc Coordinates Transform. See Knowledge base Article ID: S-001812
+                                SolidWorks.Interop.sldworks.MathPoint modelMathPoint = oMathPoint.MultiplyTransform(swMathTrans.Inverse()); //MathPoint to ModelDoc Coordinates Transform. See Knowledge base Article ID: S-001812
 
                                 //Update table position
-                                var bRet = m_swTblAnnotation.SetPosition2(((double[])newMathTrans.ArrayData)[0] + offset[0], ((double[])newMathTrans.ArrayData)[1] + offset[1], ((double[])newMathTrans.ArrayData)[2]);
+                                var bRet = m_swTblAnnotation.SetPosition2(((double[])modelMathPoint.ArrayData)[0] + offset[0], ((double[])modelMathPoint.ArrayData)[1] + offset[1], ((double[])modelMathPoint.ArrayData)[2]);
 
                                 //Refresh graphics area
                                 swModel.GraphicsRedraw2();
@@ -459,8 +459,8 @@ namespace DalviMex
             var view = this.m_swXApp.ActiveDoc.ActiveDrawingView as SolidWorks.Interop.sldworks.View;
             // Both factors default to 1, so a sheet with no readable properties leaves coordinates
             // unscaled.
-            double scaleX = 1;
-            double scaleY = 1;
+            double sheetScale = 1;
+            double viewScale = 1;
             // use the sheet scale when no drawing view is active
             if (view == null)
             {
@@ -470,23 +470,23 @@ namespace DalviMex
                 if (propArr != null)
                 {
                     // The 3rd and 4th items are the sheet scale.
-                    scaleX = (double)((propArr as Array).GetValue(2)) / (double)((propArr as Array).GetValue(3));
+                    sheetScale = (double)((propArr as Array).GetValue(2)) / (double)((propArr as Array).GetValue(3));
                 }
                 else
-                    scaleX = 1;
-                point[0] = (double)((oPosition.ArrayData as Array).GetValue(0)) / scaleX;
-                point[1] = (double)((oPosition.ArrayData as Array).GetValue(1)) / scaleX;
+                    sheetScale = 1;
+                point[0] = (double)((oPosition.ArrayData as Array).GetValue(0)) / sheetScale;
+                point[1] = (double)((oPosition.ArrayData as Array).GetValue(1)) / sheetScale;
                 point[2] = 0;
             }
             else
             {
                 double[] viewOriginCoordinates = view.Position as double[];
-                scaleY = view.ScaleDecimal;
+                viewScale = view.ScaleDecimal;
                 // Inside an active view, the view origin is subtracted before dividing by that
                 // view's decimal scale. For example, with the origin at 0.1 and a 0.5 scale, a
                 // point at 0.15 gives (0.15 − 0.1) / 0.5 = 0.1.
-                point[0] = ((double)((oPosition.ArrayData as Array).GetValue(0)) - (double)(viewOriginCoordinates as Array).GetValue(0)) / scaleY;
-                point[1] = ((double)((oPosition.ArrayData as Array).GetValue(1)) - (double)(viewOriginCoordinates as Array).GetValue(1)) / scaleY;
+                point[0] = ((double)((oPosition.ArrayData as Array).GetValue(0)) - (double)(viewOriginCoordinates as Array).GetValue(0)) / viewScale;
+                point[1] = ((double)((oPosition.ArrayData as Array).GetValue(1)) - (double)(viewOriginCoordinates as Array).GetValue(1)) / viewScale;
                 point[2] = 0;
             }
             return point;

@@ -17,8 +17,8 @@ namespace DrawingLayout
         private double m_dHeight;
         private double m_dScale;
         private double m_dSheetScale;
-        private double m_dSheetOffsetX;
-        private double m_dSheetOffsetY;
+        private double m_dSheetWidth;
+        private double m_dSheetHeight;
         private double[] m_dBoxPosition;
         private ModelDoc2 m_pModelDoc;
         private SldWorks m_swApp;
@@ -127,7 +127,7 @@ namespace DrawingLayout
             }
             // The array is stored by reference, so later writes by LoadViewData change the
             // caller's array too.
-            set { m_dViewPosition = (double[])value; }
+            set { m_dViewPosition = value; }
         }
 
         public double[] AnchorPoint // top left corner of the view outline
@@ -137,7 +137,7 @@ namespace DrawingLayout
             {
                 // AnchorPoint is written element by element in LoadViewData, so an array set here
                 // is the one that gets changed.
-                m_dAnchorPoint = (double[])value;
+                m_dAnchorPoint = value;
             }
         }
 
@@ -146,7 +146,7 @@ namespace DrawingLayout
             get { return m_dBoxPosition; }
             set
             {
-                m_dBoxPosition = (double[])value;
+                m_dBoxPosition = value;
             }
         }
 
@@ -198,27 +198,27 @@ namespace DrawingLayout
             }
         }
 
-        public double SheetOffsetX
+        public double SheetWidth
         {
             get
             {
-                return m_dSheetOffsetX;
+                return m_dSheetWidth;
             }
             set
             {
-                m_dSheetOffsetX = value;
+                m_dSheetWidth = value;
             }
         }
 
-        public double SheetOffsetY
+        public double SheetHeight
         {
             get
             {
-                return m_dSheetOffsetY;
+                return m_dSheetHeight;
             }
             set
             {
-                m_dSheetOffsetY = value;
+                m_dSheetHeight = value;
             }
         }
 
@@ -270,12 +270,11 @@ namespace DrawingLayout
             m_dViewPosition[1] = position[1];
             m_dViewPosition[2] = 0;
 
-            DrawingDoc drawingID = swDrawingDoc;
             bool retVal;
 
             // Activating the sheet named by the first view changes which sheet GetCurrentSheet
             // returns below; the result is not checked.
-            retVal = drawingID.ActivateSheet(((View)swDrawingDoc.GetFirstView()).Name);
+            retVal = swDrawingDoc.ActivateSheet(((View)swDrawingDoc.GetFirstView()).Name);
 
             Sheet sheetCurrentSheet = (Sheet)swDrawingDoc.GetCurrentSheet();
 
@@ -284,8 +283,8 @@ namespace DrawingLayout
             // Sheet scale is the ratio of the third and fourth sheet properties; a zero fourth
             // entry would make this infinite or NaN, and DrawDebugPoints divides by it.
             SheetScale = dSheetProperties[2] / dSheetProperties[3];
-            SheetOffsetX = dSheetProperties[5];
-            SheetOffsetY = dSheetProperties[6];
+            SheetWidth = dSheetProperties[5];
+            SheetHeight = dSheetProperties[6];
             // GetOutline returns xmin, ymin, xmax, ymax, so width and height are the spans of
             // those pairs.
             Width = dActiveViewOutline[2] - dActiveViewOutline[0];
@@ -357,23 +356,23 @@ namespace DrawingLayout
         //   return the quadrant of the view box that holds the position
         public int GetQuadrant(double[] dPosition)
         {
-            double[] dxCenter = new double[3];//0, 0, 0
-            dxCenter[0] = m_dAnchorPoint[0] + m_dWidth / 2;
-            dxCenter[1] = m_dAnchorPoint[1] - m_dHeight / 2;
-            dxCenter[2] = 0;
+            double[] dCenter = new double[3];//0, 0, 0
+            dCenter[0] = m_dAnchorPoint[0] + m_dWidth / 2;
+            dCenter[1] = m_dAnchorPoint[1] - m_dHeight / 2;
+            dCenter[2] = 0;
             // Quadrants are numbered anticlockwise from the top right: 1 top right, 2 top left, 3
             // bottom left, 4 bottom right. Points on the centre lines go to the right or upper
             // side.
-            if (dPosition[0] >= dxCenter[0])
+            if (dPosition[0] >= dCenter[0])
             {
-                if (dPosition[1] >= dxCenter[1])
+                if (dPosition[1] >= dCenter[1])
                     return 1;
                 else
                     return 4;
             }
             else
             {
-                if (dPosition[1] >= dxCenter[1])
+                if (dPosition[1] >= dCenter[1])
                     return 2;
                 else
                     return 3;

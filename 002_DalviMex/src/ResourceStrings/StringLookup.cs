@@ -6,9 +6,5 @@ namespace ResourceStrings
     internal static class StringLookup
     {
         public static string GetString(int id) { return String.Empty; }
-
-        public static string Get(int id) { return String.Empty; }
-
-        public static string dcNM5rjvuI(int id) { return String.Empty; }
     }
 }

@@ -130,7 +130,7 @@ namespace DalviMex.DrawingRaster
             swView.SetLightweightToResolved();
 
             //Get the view scale
-            double ViewScale = (double)swView.ScaleDecimal;
+            double ViewScale = swView.ScaleDecimal;
 
             //Get the view position
             double[] ViewPosition = (double[])swView.Position;
@@ -140,24 +140,21 @@ namespace DalviMex.DrawingRaster
             {
                 // The count call runs first and gates the fetch, so the array is never read when
                 // the view has no polylines.
-                short flags = (short)0;
+                short flags = 0;
                 int polyline_count = 0;
                 if (swView.GetPolyLineCount5(flags, out polyline_count) > 0)
                 {
-                    object polylines_obj = null;
-
-                    polylines_obj = swView.GetPolylines5(flags);
-                    double[] polylines_arr = (double[])polylines_obj;
+                    double[] polylines_arr = (double[])swView.GetPolylines5(flags);
 
                     int i = 0;
                     while (i < polylines_arr.Length)
                     {
                         // Each record begins with its element type. When the type is 1, the next
                         // value is also read, and the header of that record grows by that value.
-                        int myArcDirection = (int)polylines_arr[i];			//Element type. 0 => Line, 1 => Arc.
+                        int myElementType = (int)polylines_arr[i];			//Element type. 0 => Line, 1 => Arc.
                         int myArcSlope = 0;									//Arc slope.     0 => Negative, 1 => Positive.          Only valid for arcs
 
-                        if (myArcDirection == 1)	//Actually... this is an arc!!
+                        if (myElementType == 1)	//Actually... this is an arc!!
                         {
                             // This stops on a truncated arc record instead of reading past the end
                             // of the array.
@@ -178,8 +175,8 @@ namespace DalviMex.DrawingRaster
                         {
                             int index = startCoord + 7;
 
-                            if ((myArcDirection == 0 && bProcessLines)
-                                || (myArcDirection == 1 && bProcessArcs))
+                            if ((myElementType == 0 && bProcessLines)
+                                || (myElementType == 1 && bProcessArcs))
                             {
                                 // Each step takes a 3-value point (x, y, z) and the next one as
                                 // one segment.
@@ -231,14 +228,14 @@ namespace DalviMex.DrawingRaster
             if (bProcessAnnotations && swView.GetAnnotationCount() > 0)
             {
                 object[] annotations = (object[])swView.GetAnnotations();
-                foreach (SolidWorks.Interop.sldworks.Annotation annVariant in annotations)
+                foreach (SolidWorks.Interop.sldworks.Annotation swAnnotation in annotations)
                 {
                     double[] textPos = new double[2];                  
                     double textWidth, textHeight;
                     // Marks the four edges of the text box and both of its diagonals. The
                     // diagonals also mark cells across the inside of the box, not just around its
                     // border.
-                    if (GetAnnotationBoundingBox(annVariant, ref textPos, out textWidth, out textHeight))
+                    if (GetAnnotationBoundingBox(swAnnotation, ref textPos, out textWidth, out textHeight))
                     {
                         double[] sheetPoint1 = { textPos[0], textPos[1], 0 };
                         double[] sheetPoint2 = { textPos[0] + textWidth, textPos[1], 0 };
@@ -256,7 +253,7 @@ namespace DalviMex.DrawingRaster
                     {
                         // With no text box, only the single cell under the annotation's position
                         // is marked.
-                        double[] annPos = (double[])annVariant.GetPosition();
+                        double[] annPos = (double[])swAnnotation.GetPosition();
                         if (annPos != null) SetCellInUse(annPos[0], annPos[1]);
                     }
                 }
@@ -270,8 +267,7 @@ namespace DalviMex.DrawingRaster
                 {
                     // Each line record holds 12 values. The two endpoints are values 6 to 8 and 9
                     // to 11, and they are in view space like the polylines.
-                    object sketchLines_obj = swView.GetLines4((short)myCrossHatch);
-                    double[] sketchLines_arr = (double[])sketchLines_obj;
+                    double[] sketchLines_arr = (double[])swView.GetLines4((short)myCrossHatch);
 
                     for (int i = 0; i < sketchLines_arr.Length; i = i + 12)
                     {
@@ -511,7 +507,7 @@ namespace DalviMex.DrawingRaster
         #region Private Methods
         //Returns the annotation bounding box, only ONE of the notes bounding box that compose the annotation will be returned.
         [MethodImpl(MethodImplOptions.NoInlining)] 
-        private static bool GetAnnotationBoundingBox(SolidWorks.Interop.sldworks.Annotation a, ref double[] bb_pos, out double bb_width, out double bb_height)
+        private static bool GetAnnotationBoundingBox(SolidWorks.Interop.sldworks.Annotation swAnnotation, ref double[] bb_pos, out double bb_width, out double bb_height)
         {
             bb_pos = new double[2];
             bb_pos[0] = 0.0;
@@ -519,14 +515,14 @@ namespace DalviMex.DrawingRaster
             bb_width = 0.0;
             bb_height = 0.0;
 
-            if (a == null) return false;
+            if (swAnnotation == null) return false;
 
-            SolidWorks.Interop.sldworks.DisplayData swDisplayData = (SolidWorks.Interop.sldworks.DisplayData)a.GetDisplayData();
+            SolidWorks.Interop.sldworks.DisplayData swDisplayData = (SolidWorks.Interop.sldworks.DisplayData)swAnnotation.GetDisplayData();
             int iTextCount = swDisplayData.GetTextCount();
             if (iTextCount == 0) return false;
 
             double dAnn_Angle = swDisplayData.GetTextAngleAtIndex(0);
-            double[] dAnn_Pos = (double[])a.GetPosition();
+            double[] dAnn_Pos = (double[])swAnnotation.GetPosition();
 
             // These bounds start well outside any sheet size, so the first text line always
             // replaces them.
@@ -686,11 +682,11 @@ namespace DalviMex.DrawingRaster
                 // to the cells in between, and the end cell was marked above.
                 for (double j = 1; j < length_units; j++)
                 {
-                    int iIndex1 = (int)(s0_int[0] + U[0] * j);					
-                    int iIndex2 = (int)(s0_int[1] + U[1] * j);
+                    int iCol = (int)(s0_int[0] + U[0] * j);					
+                    int iRow = (int)(s0_int[1] + U[1] * j);
                     
                     //Activate the cells the lies in the path
-                    m_bCellMatrix[iIndex2, iIndex1] = true;
+                    m_bCellMatrix[iRow, iCol] = true;
                 }
             }
         }
@@ -779,27 +775,23 @@ namespace DalviMex.DrawingRaster
 
                             if (iQ1ExtraDist < iQ4ExtraDist)
                             {
-                                col = col;
                                 row = iQ1Row;
                                 bVerticalMove = true;
                             }
                             else
                             {
                                 col = iQ4Col;
-                                row = row;
                                 bVerticalMove = false;
                             }
                         }
                         else if (bCheckQ12)	//We should prefer the direction up.
                         {
-                            col = col;
                             row = iQ1Row;
                             bVerticalMove = true;
                         }
                         else //We should prefer the direction right.
                         {
                             col = iQ4Col;
-                            row = row;
                             bVerticalMove = false;
                         }
                     }
@@ -848,27 +840,23 @@ namespace DalviMex.DrawingRaster
 
                             if (iQ1ExtraDist < iQ2ExtraDist)
                             {
-                                col = col;
                                 row = iQ1Row;
                                 bVerticalMove = true;
                             }
                             else
                             {
                                 col = iQ2Col;
-                                row = row;
                                 bVerticalMove = false;
                             }
                         }
                         else if (bCheckQ12)	//We should prefer the direction up.
                         {
-                            col = col;
                             row = iQ1Row;
                             bVerticalMove = true;
                         }
                         else //We should prefer the direction left.
                         {
                             col = iQ2Col;
-                            row = row;
                             bVerticalMove = false;
                         }
                     }
@@ -913,27 +901,23 @@ namespace DalviMex.DrawingRaster
 
                             if (iQ2ExtraDist < iQ3ExtraDist)
                             {
-                                col = col;
                                 row = iQ2Row;
                                 bVerticalMove = true;
                             }
                             else
                             {
                                 col = iQ3Col;
-                                row = row;
                                 bVerticalMove = false;
                             }
                         }
                         else if (bCheckQ12)	//We should prefer the direction down.
                         {
-                            col = col;
                             row = iQ2Row;
                             bVerticalMove = true;
                         }
                         else //We should prefer the direction left.
                         {
                             col = iQ3Col;
-                            row = row;
                             bVerticalMove = false;
                         }
                     }
@@ -979,27 +963,23 @@ namespace DalviMex.DrawingRaster
                             // Here too, a tie goes to the horizontal result.
                             if (iQ4ExtraDist < iQ3ExtraDist)
                             {
-                                col = col;
                                 row = iQ4Row;
                                 bVerticalMove = true;
                             }
                             else
                             {
                                 col = iQ3Col;
-                                row = row;
                                 bVerticalMove = false;
                             }
                         }
                         else if (bCheckQ12)	//We should prefer the direction down.
                         {
-                            col = col;
                             row = iQ4Row;
                             bVerticalMove = true;
                         }
                         else //We should prefer the direction right.
                         {
                             col = iQ3Col;
-                            row = row;
                             bVerticalMove = false;
                         }
                     }
@@ -1007,9 +987,7 @@ namespace DalviMex.DrawingRaster
             } //End of switch(myQuadrant)
 
             //All variables have been assigned now, so calculate the point
-            double[] pt_OnFreeCell = GetCellSheetPos(row, col);
-
-            pt_sheet_on_free_cell = pt_OnFreeCell;
+            pt_sheet_on_free_cell = GetCellSheetPos(row, col);
 
             return bResult;
         }
@@ -1138,10 +1116,9 @@ namespace DalviMex.DrawingRaster
         public void DrawRaster()
         {
             //Get the current sheet
-            SolidWorks.Interop.sldworks.DrawingDoc swDrawingDoc = m_swDrawingDoc;
             // Runs only in DEBUG builds; the Conditional attribute removes calls to it elsewhere.
             // The sheet is activated by the name of the first view, which is the sheet.
-            bool status = swDrawingDoc.ActivateSheet(((SolidWorks.Interop.sldworks.View)(m_swDrawingDoc.GetFirstView())).Name);
+            bool status = m_swDrawingDoc.ActivateSheet(((SolidWorks.Interop.sldworks.View)(m_swDrawingDoc.GetFirstView())).Name);
 
             //Activate sketching on the sheet
             SolidWorks.Interop.sldworks.SketchManager mySketchManager = m_swModel.SketchManager;
@@ -1216,8 +1193,7 @@ namespace DalviMex.DrawingRaster
         public void DrawPoint(double sheet_x, double sheet_y)
         {
             //Get the current sheet
-            SolidWorks.Interop.sldworks.DrawingDoc swDrawingDoc = m_swDrawingDoc;
-            bool status = swDrawingDoc.ActivateSheet(((SolidWorks.Interop.sldworks.View)(m_swDrawingDoc.GetFirstView())).Name);
+            bool status = m_swDrawingDoc.ActivateSheet(((SolidWorks.Interop.sldworks.View)(m_swDrawingDoc.GetFirstView())).Name);
 
             //Sketch the point
             SolidWorks.Interop.sldworks.SketchManager mySketchManager = m_swModel.SketchManager;

@@ -204,16 +204,16 @@ namespace DalviMex.Interface
         [MethodImpl(MethodImplOptions.NoInlining)]
         ArrayList IDalviMex.GetINISections()
         {
-            ArrayList A4aSections = new ArrayList();
+            ArrayList aSections = new ArrayList();
 
             if (cpwINIFile == null)
-                return A4aSections;
+                return aSections;
 
             foreach (IniParsing.IniFile.IniSection section in cpwINIFile.GetSections())
             {
-                A4aSections.Add(section.GetName());
+                aSections.Add(section.GetName());
             }
-            return A4aSections;
+            return aSections;
         }
         [MethodImpl(MethodImplOptions.NoInlining)]
         bool IDalviMex.ShowLicenseForm(ref string err_msg)

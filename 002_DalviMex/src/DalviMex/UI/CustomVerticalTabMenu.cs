@@ -86,7 +86,7 @@ namespace DalviMex.UI
                 tableLayoutPanel1.RowStyles.Clear();
                 // One row more than there are pages, but only the page rows get a 30-pixel style.
                 // With 3 pages, RowCount is 4.
-                tableLayoutPanel1.RowCount = ((TabControl)UsedTabControl).TabPages.Count + 1;
+                tableLayoutPanel1.RowCount = UsedTabControl.TabPages.Count + 1;
 
                 foreach (TabPage p in UsedTabControl.TabPages)
                 {
@@ -225,7 +225,7 @@ namespace DalviMex.UI
         private void name_Click(object sender, EventArgs e)
         {
             // Only Ctrl on its own counts. Ctrl+Shift clears the selection like a plain click.
-            Keys ModifierKeys = Control.ModifierKeys;
+            Keys modifierKeys = Control.ModifierKeys;
 
             foreach (String name in currentNames)
             {
@@ -233,7 +233,7 @@ namespace DalviMex.UI
                 {
                     // A plain click clears everything first, so the clicked name always ends up as
                     // the only selection. Only Ctrl-clicks can deselect a name.
-                    if (ModifierKeys != Keys.Control)
+                    if (modifierKeys != Keys.Control)
                         selected.Clear();
 
                     if (!selected.Contains(name))
