@@ -43,7 +43,7 @@ Public Class LicenseManagerTests
     End Sub
 
     <Fact>
-    Public Sub J1_SilentActivationIsRefusedWithTheServersReason()
+    Public Sub SilentActivationIsRefusedWithTheServersReason()
         Dim lm As PWLicenseManager3 = NewManager()
         lm.LicenseActivateSilent(m_Server.Address, PRODUCT, 90, "test", True, 5000, "2.0")
         Assert.False(lm.LicenseIsValid)
@@ -51,7 +51,7 @@ Public Class LicenseManagerTests
     End Sub
 
     <Fact>
-    Public Sub J2_ActivationGoesThroughTheStoredProxy()
+    Public Sub ActivationGoesThroughTheStoredProxy()
         StoreProxy("127.0.0.1", m_Server.Port.ToString())
         Dim lm As PWLicenseManager3 = NewManager()
         Assert.True(lm.ProxyDetailsStored)
@@ -62,7 +62,7 @@ Public Class LicenseManagerTests
     End Sub
 
     <Fact>
-    Public Sub J2_WithoutStoredProxyNoRequestIsSent()
+    Public Sub WithoutStoredProxyNoRequestIsSent()
         Registry.CurrentUser.CreateSubKey("Software\PWLicenseManager").DeleteSubKeyTree("LicenseAdmin", False)
         Dim lm As PWLicenseManager3 = NewManager()
         Assert.False(lm.ProxyDetailsStored)
@@ -73,7 +73,7 @@ Public Class LicenseManagerTests
     End Sub
 
     <Fact>
-    Public Sub J3_ReturnIsRefused()
+    Public Sub ReturnIsRefused()
         Dim lm As PWLicenseManager3 = NewManager()
         Assert.False(lm.LicenseReturnSilent(m_Server.Address, PRODUCT, "test", True, 5000))
         Assert.False(lm.LicenseReturnSuccessful)
@@ -81,14 +81,14 @@ Public Class LicenseManagerTests
     End Sub
 
     <Fact>
-    Public Sub J4_NoLocalLicenseAfterARefusal()
+    Public Sub NoLocalLicenseAfterARefusal()
         Dim lm As PWLicenseManager3 = NewManager()
         lm.Init(False, PRODUCT, m_Server.Address, 90, "test")
         Assert.False(lm.CheckLocalLicenseExistsAndValid(PRODUCT))
     End Sub
 
     <Fact>
-    Public Sub J5_LicenseDialogOpensActivatesAndReturns()
+    Public Sub LicenseDialogOpensActivatesAndReturns()
         Dim lm As PWLicenseManager3 = NewManager()
         lm.LicenseActivateForm(m_Server.Address, PRODUCT, 90, "formtest", True, 5000, "2.0", "", True)
         Assert.Contains("action=activate&product=" & PRODUCT & "&serial=&info=formtest", m_Server.Output)
@@ -96,7 +96,7 @@ Public Class LicenseManagerTests
     End Sub
 
     <Fact>
-    Public Sub J6_VersionListReportsNewerAndCurrentVersion()
+    Public Sub VersionListReportsNewerAndCurrentVersion()
         Dim sLong As String = "", sShort As String = "", sError As String = ""
         Assert.True(LicenseControl.CheckForNewVersion(m_Server.Address, PRODUCT, "2.0", sLong, sShort, sError))
         Assert.Contains("2.1", sShort)
@@ -107,7 +107,7 @@ Public Class LicenseManagerTests
     End Sub
 
     <Fact>
-    Public Sub J7_DetailsAndErrorTextAfterARefusal()
+    Public Sub DetailsAndErrorTextAfterARefusal()
         Dim lm As PWLicenseManager3 = NewManager()
         lm.Init(False, PRODUCT, m_Server.Address, 90, "test")
         Assert.Equal("0", lm.LicensesInUse)

@@ -32,7 +32,7 @@ namespace DalviMex.Tests
         private static double[] Pt(double x, double y) { return new[] { x, y, 0 }; }
 
         [Fact]
-        public void J20_DrawingRaster_MarksTheDrawingAndFindsAFreeCell()
+        public void DrawingRaster_MarksTheDrawingAndFindsAFreeCell()
         {
             Note note = dwg.InsertNote("FKM");
             ((Annotation)note.GetAnnotation()).SetPosition2(0.2, 0.18, 0);
@@ -62,7 +62,7 @@ namespace DalviMex.Tests
         }
 
         [Fact]
-        public void J21_ViewBoxAndDragging()
+        public void ViewBoxAndDragging()
         {
             Box byView = new Box(dwg, front), byName = new Box(dwg, "Front");
             foreach (Box box in new[] { byView, byName })

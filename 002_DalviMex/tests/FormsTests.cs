@@ -16,7 +16,7 @@ namespace DalviMex.Tests
         }
 
         [Fact]
-        public void J18_IniDialog_EditSave()
+        public void IniDialog_EditSave()
         {
             string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".ini");
             File.WriteAllText(file, "[Main]\n;the part's name\nName=Shaft\nDebug=false\n");
@@ -45,7 +45,7 @@ namespace DalviMex.Tests
         }
 
         [Fact]
-        public void J19_MessageForm()
+        public void MessageForm_AnswerAndCheckbox()
         {
             Env.Ui(() =>
             {
@@ -58,7 +58,7 @@ namespace DalviMex.Tests
         }
 
         [Fact]
-        public void J19_FormTemplateWithToolbar()
+        public void FormTemplateWithToolbar()
         {
             Env.Ui(() =>
             {
@@ -73,7 +73,7 @@ namespace DalviMex.Tests
         }
 
         [Fact]
-        public void J19_VerticalTabMenu()
+        public void VerticalTabMenu()
         {
             Env.Ui(() =>
             {
@@ -99,7 +99,7 @@ namespace DalviMex.Tests
         }
 
         [Fact]
-        public void J19_ImageButton()
+        public void ImageButton()
         {
             Env.Ui(() =>
             {

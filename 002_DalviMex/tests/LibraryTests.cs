@@ -18,7 +18,7 @@ namespace DalviMex.Tests
         public void Dispose() { Env.ClearRegistry(); }
 
         [Fact]
-        public void J8_VersionChecks()
+        public void VersionChecks()
         {
             SldWorks app = new SldWorks("27.0.0");
             IDalviMex lib = Env.Lib(app);
@@ -65,7 +65,7 @@ namespace DalviMex.Tests
         }
 
         [Fact]
-        public void J9_DataPaths()
+        public void DataPaths()
         {
             Env.ClearRegistry();
             IDalviMex lib = Env.Lib(new SldWorks());
@@ -122,7 +122,7 @@ namespace DalviMex.Tests
         }
 
         [Fact]
-        public void J10_ServicePackAndVersionYear()
+        public void ServicePackAndVersionYear()
         {
             IDalviMex lib = Env.Lib(new SldWorks());
 
@@ -161,7 +161,7 @@ namespace DalviMex.Tests
         }
 
         [Fact]
-        public void J11_BetaExpiry()
+        public void BetaExpiry()
         {
             bool expired;
             string date = DateTime.Now.AddDays(-61).ToString("yy.MM.dd", CultureInfo.InvariantCulture);
@@ -176,7 +176,7 @@ namespace DalviMex.Tests
         }
 
         [Fact]
-        public void J12_LanguageSwitch()
+        public void LanguageSwitch()
         {
             Env.Ui(() =>
             {
@@ -191,14 +191,14 @@ namespace DalviMex.Tests
         }
 
         [Fact]
-        public void J13_BackgroundColor()
+        public void BackgroundColor()
         {
             Assert.Equal(Color.FromArgb(255, 227, 230, 234), Env.Lib(new SldWorks("15.0.0")).GetSWXBackgroundColor());
             Assert.Equal(Color.FromArgb(255, 247, 247, 247), Env.Lib(new SldWorks("27.0.0")).GetSWXBackgroundColor());
         }
 
         [Fact]
-        public void J14_ReloadMark()
+        public void ReloadMark()
         {
             SldWorks app = new SldWorks();
             IDalviMex lib = Env.Lib(app);
@@ -214,7 +214,7 @@ namespace DalviMex.Tests
         }
 
         [Fact]
-        public void J15_IniFile()
+        public void IniFile()
         {
             string file = Path.GetTempFileName();
             File.WriteAllText(file, "[Main]\nName=Shaft\nDebug=false\n[Paths]\nData=/data\n");
@@ -236,7 +236,7 @@ namespace DalviMex.Tests
         /// written, and the call still reports true (as it does for any exit code).
         /// </summary>
         [Fact]
-        public void J16_RegistryPathToIni_WithoutRegExe_WritesNothing()
+        public void RegistryPathToIni_WithoutRegExe_WritesNothing()
         {
             string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".ini");
             Assert.True(Env.Lib(new SldWorks()).CreateINIFileFromRegistryPath(@"HKEY_CURRENT_USER\SOFTWARE\WellaLia", file));

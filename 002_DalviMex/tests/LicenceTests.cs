@@ -19,7 +19,7 @@ namespace DalviMex.Tests
         public void Dispose() { Env.ClearRegistry(); }
 
         [Fact]
-        public void J17_LicenceManager_RefusesEveryCall()
+        public void LicenceManager_RefusesEveryCall()
         {
             Env.ClearRegistry();
             Registry.LocalMachine.CreateSubKey(@"SOFTWARE\WellaLia").SetValue("hostname", "127.0.0.1");
@@ -58,7 +58,7 @@ namespace DalviMex.Tests
         }
 
         [Fact]
-        public void J17_SolidLineFileLicence_RefusesEveryCall()
+        public void SolidLineFileLicence_RefusesEveryCall()
         {
             Env.ClearRegistry();
             string licence = Path.GetTempFileName();

@@ -11,7 +11,7 @@ namespace DraveTra.PWSimExtender.Tests
     public class AddinTests
     {
         [Fact]
-        public void J22_Connect_AddsCommandGroupToolbarAndHelpEntry_DisconnectRemovesThem()
+        public void Connect_AddsCommandGroupToolbarAndHelpEntry_DisconnectRemovesThem()
         {
             SldWorks swApp = Host.App("cube.txt");
             SwAddin addin = Host.Connect(swApp);
@@ -27,7 +27,7 @@ namespace DraveTra.PWSimExtender.Tests
         }
 
         [Fact]
-        public void J23_FKMCommand_LicenceRefusedByServer_EndsBeforeThePage()
+        public void FKMCommand_LicenceRefusedByServer_EndsBeforeThePage()
         {
             string server;
             using (System.Diagnostics.Process process = Host.LicenseServer(out server))
@@ -46,7 +46,7 @@ namespace DraveTra.PWSimExtender.Tests
         }
 
         [Fact]
-        public void J23_BehindTheGate_ModelWithoutResults_AsksToRunTheStudyFirst()
+        public void BehindTheGate_ModelWithoutResults_AsksToRunTheStudyFirst()
         {
             SldWorks swApp = Host.App("cube_unsolved.txt");
             cPWFKM pwFKM = new cPWFKM(swApp, Host.Connect(swApp));
@@ -72,7 +72,7 @@ namespace DraveTra.PWSimExtender.Tests
         }
 
         [Fact]
-        public void J28_LicenseInfo_OpensTheLicenceDialog()
+        public void LicenseInfo_OpensTheLicenceDialog()
         {
             SldWorks swApp = Host.App("cube.txt");
             Host.Connect(swApp);

@@ -5,7 +5,7 @@ using DalviMex;
 using DalviMex.DrawingRaster;
 using SolidWorks.Interop.sldworks;
 
-// The drawing helpers (J20, J21) on a drawing of the stand-in host: an A4 sheet with a view of a plate,
+// The drawing helpers on a drawing of the stand-in host: an A4 sheet with a view of a plate,
 // a dimension, a note, a table, a symbol and a block.
 static class DrawingRun
 {
@@ -43,21 +43,21 @@ static class DrawingRun
         cDrawingRaster raster = new cDrawingRaster(app, dwg, 0.01, 0.01);
         Func<int> busy = () => raster.GetCellMatrix.Cast<bool>().Count(c => c);
         double[] free = new double[3];
-        Job("J20 raster rows x columns", () => raster.GetTotalCellMatrixRows + " x " + raster.GetTotalCellMatrixColumns);
-        Job("J20 ProcessCellsinView(Front, Lines) cells in use", () => { raster.ProcessCellsinView(front, GeometryElements_e.Lines); return busy(); });
-        Job("J20 + Arcs", () => { raster.ProcessCellsinView(front, GeometryElements_e.Arcs); return busy(); });
-        Job("J20 + DimLines", () => { raster.ProcessCellsinView(front, GeometryElements_e.DimLines); return busy(); });
-        Job("J20 ProcessCellsinViews (all) cells in use", () => { raster.ProcessCellsinViews(); return busy(); });
-        Job("J20 IsCellInUse plate corner (0.055, 0.075) / inside the plate (0.13, 0.09)", () => raster.IsCellInUse(0.055, 0.075) + " / " + raster.IsCellInUse(0.13, 0.09));
-        Job("J20 GetFreeCellPos (0.115, 0.105) in the view", () => raster.GetFreeCellPos(new[] { 0.115, 0.105, 0 }, false, ref free) + " at " + string.Join(", ", free));
-        Job("J20 GetFreeCellPos (0.115, 0.105) on the bounding box", () => raster.GetFreeCellPos(new[] { 0.115, 0.105, 0 }, true, ref free) + " at " + string.Join(", ", free));
-        Job("J20 GetFreeCellPos (0.115, 0.105) on the bounding box, 3 cells away", () => raster.GetFreeCellPos(new[] { 0.115, 0.105, 0 }, true, ref free, 3) + " at " + string.Join(", ", free));
-        Job("J20 GetFreeSheetCellPos (0.2, 0.1)", () => raster.GetFreeSheetCellPos(new[] { 0.2, 0.1, 0 }, ref free) + " at " + string.Join(", ", free));
-        Job("J20 SetCellInUse (0.205, 0.105), IsCellInUse", () => { raster.SetCellInUse(0.205, 0.105); return raster.IsCellInUse(10, 20); });
+        Job("raster rows x columns", () => raster.GetTotalCellMatrixRows + " x " + raster.GetTotalCellMatrixColumns);
+        Job("ProcessCellsinView(Front, Lines) cells in use", () => { raster.ProcessCellsinView(front, GeometryElements_e.Lines); return busy(); });
+        Job("+ Arcs", () => { raster.ProcessCellsinView(front, GeometryElements_e.Arcs); return busy(); });
+        Job("+ DimLines", () => { raster.ProcessCellsinView(front, GeometryElements_e.DimLines); return busy(); });
+        Job("ProcessCellsinViews (all) cells in use", () => { raster.ProcessCellsinViews(); return busy(); });
+        Job("IsCellInUse plate corner (0.055, 0.075) / inside the plate (0.13, 0.09)", () => raster.IsCellInUse(0.055, 0.075) + " / " + raster.IsCellInUse(0.13, 0.09));
+        Job("GetFreeCellPos (0.115, 0.105) in the view", () => raster.GetFreeCellPos(new[] { 0.115, 0.105, 0 }, false, ref free) + " at " + string.Join(", ", free));
+        Job("GetFreeCellPos (0.115, 0.105) on the bounding box", () => raster.GetFreeCellPos(new[] { 0.115, 0.105, 0 }, true, ref free) + " at " + string.Join(", ", free));
+        Job("GetFreeCellPos (0.115, 0.105) on the bounding box, 3 cells away", () => raster.GetFreeCellPos(new[] { 0.115, 0.105, 0 }, true, ref free, 3) + " at " + string.Join(", ", free));
+        Job("GetFreeSheetCellPos (0.2, 0.1)", () => raster.GetFreeSheetCellPos(new[] { 0.2, 0.1, 0 }, ref free) + " at " + string.Join(", ", free));
+        Job("SetCellInUse (0.205, 0.105), IsCellInUse", () => { raster.SetCellInUse(0.205, 0.105); return raster.IsCellInUse(10, 20); });
         View sheet = dwg.Sheets[0].Views[0];
-        Job("J20 DrawRaster, DrawPoint (0.2, 0.1): sketch lines / notes / points on the sheet", () => { raster.DrawRaster(); raster.DrawPoint(0.2, 0.1); return sheet.SketchLines.Count + " / " + sheet.Annotations.Count + " / " + sheet.SketchPoints.Count; });
-        Job("J20 ClearMatrix cells in use", () => { raster.ClearMatrix(); return busy(); });
-        Job("J20 every cell in use: GetFreeSheetCellPos", () =>
+        Job("DrawRaster, DrawPoint (0.2, 0.1): sketch lines / notes / points on the sheet", () => { raster.DrawRaster(); raster.DrawPoint(0.2, 0.1); return sheet.SketchLines.Count + " / " + sheet.Annotations.Count + " / " + sheet.SketchPoints.Count; });
+        Job("ClearMatrix cells in use", () => { raster.ClearMatrix(); return busy(); });
+        Job("every cell in use: GetFreeSheetCellPos", () =>
         {
             for (int i = 0; i < raster.GetTotalCellMatrixRows; i++)
                 for (int j = 0; j < raster.GetTotalCellMatrixColumns; j++)
@@ -68,13 +68,13 @@ static class DrawingRun
         object byView = Activator.CreateInstance(BoxType, new object[] { dwg, front });
         object byName = Activator.CreateInstance(BoxType, new object[] { dwg, "Front" });
         foreach (object box in new[] { byView, byName })
-            Job("J21 DrawingViewBox " + Get(box, "ViewName") + ": anchor, width, height, scale, sheet scale", () => ((double[])Get(box, "AnchorPoint")).Take(2).Concat(new[] { "Width", "Height", "Scale", "SheetScale" }.Select(p => (double)Get(box, p))).ToArray());
-        Job("J21 LoadViewData", () => Call(byName, "LoadViewData"));
-        Job("J21 ContainsPoint (0.1, 0.1) / (0.2, 0.1)", () => Call(byView, "ContainsPoint", new[] { 0.1, 0.1, 0 }) + " / " + Call(byView, "ContainsPoint", new[] { 0.2, 0.1, 0 }));
-        Job("J21 GetQuadrant (0.12, 0.11) (0.08, 0.11) (0.08, 0.09) (0.12, 0.09)", () => string.Join(" ", new[] { new[] { 0.12, 0.11, 0 }, new[] { 0.08, 0.11, 0 }, new[] { 0.08, 0.09, 0 }, new[] { 0.12, 0.09, 0 } }.Select(p => Call(byView, "GetQuadrant", p))));
+            Job("DrawingViewBox " + Get(box, "ViewName") + ": anchor, width, height, scale, sheet scale", () => ((double[])Get(box, "AnchorPoint")).Take(2).Concat(new[] { "Width", "Height", "Scale", "SheetScale" }.Select(p => (double)Get(box, p))).ToArray());
+        Job("LoadViewData", () => Call(byName, "LoadViewData"));
+        Job("ContainsPoint (0.1, 0.1) / (0.2, 0.1)", () => Call(byView, "ContainsPoint", new[] { 0.1, 0.1, 0 }) + " / " + Call(byView, "ContainsPoint", new[] { 0.2, 0.1, 0 }));
+        Job("GetQuadrant (0.12, 0.11) (0.08, 0.11) (0.08, 0.09) (0.12, 0.09)", () => string.Join(" ", new[] { new[] { 0.12, 0.11, 0 }, new[] { 0.08, 0.11, 0 }, new[] { 0.08, 0.09, 0 }, new[] { 0.12, 0.09, 0 } }.Select(p => Call(byView, "GetQuadrant", p))));
         object missing = Activator.CreateInstance(BoxType, new object[] { dwg, "Missing" });
-        Job("J21 DrawingViewBox Missing: name, LoadViewData", () => "\"" + Get(missing, "ViewName") + "\", " + Call(missing, "LoadViewData"));
-        Job("J21 DeleteView (the view's selection type is a hidden string), Front still there", () => Call(byName, "DeleteView") + ", " + dwg.Sheets[0].Views.Contains(front));
+        Job("DrawingViewBox Missing: name, LoadViewData", () => "\"" + Get(missing, "ViewName") + "\", " + Call(missing, "LoadViewData"));
+        Job("DeleteView (the view's selection type is a hidden string), Front still there", () => Call(byName, "DeleteView") + ", " + dwg.Sheets[0].Views.Contains(front));
 
         cDragSWXObject drag = new cDragSWXObject(app);
         drag.InitMouse();
@@ -83,13 +83,13 @@ static class DrawingRun
         drag.msMouse.MouseLBtnUpNotify += drag.ms_MouseLBtnUpNotify;
         Func<string> selected = () => string.Join(",", dwg.Selected.Select(o => o is Annotation ? string.Join("|", ((Annotation)o).Text) : o.GetType().Name));
         Func<object, object> where = o => o is SketchBlockInstance ? ((SketchBlockInstance)o).InstancePosition.ArrayData : (o is Annotation ? (dynamic)o : ((dynamic)o).GetAnnotation()).GetPosition();
-        Job("J21 MouseDown at (0.26, 0.125) on the sheet: drag mode, selected", () => { drag.MouseDown(0.26, 0.125, 0); return drag.DragMode + ", " + selected(); });
-        Job("J21   button down, up: drag mode, selected", () => { drag.msMouse.LButtonDown(400, 500); drag.msMouse.LButtonUp(400, 500); return drag.DragMode + ", \"" + selected() + "\""; });
+        Job("MouseDown at (0.26, 0.125) on the sheet: drag mode, selected", () => { drag.MouseDown(0.26, 0.125, 0); return drag.DragMode + ", " + selected(); });
+        Job("  button down, up: drag mode, selected", () => { drag.msMouse.LButtonDown(400, 500); drag.msMouse.LButtonUp(400, 500); return drag.DragMode + ", \"" + selected() + "\""; });
         foreach (object item in new object[] { note, table, symbol, note.GetAnnotation(), block })
         {
-            Job("J21 MouseDown(" + item.GetType().Name + "): drag mode, selected", () => { ((dynamic)drag).MouseDown((dynamic)item); return drag.DragMode + ", " + selected(); });
-            Job("J21   the user moves the mouse to (400, 500) of the window: position", () => { drag.msMouse.Move(400, 500); return where(item); });
-            Job("J21   button down, up: drag mode, selected", () => { drag.msMouse.LButtonDown(400, 500); drag.msMouse.LButtonUp(400, 500); return drag.DragMode + ", \"" + selected() + "\""; });
+            Job("MouseDown(" + item.GetType().Name + "): drag mode, selected", () => { ((dynamic)drag).MouseDown((dynamic)item); return drag.DragMode + ", " + selected(); });
+            Job("  the user moves the mouse to (400, 500) of the window: position", () => { drag.msMouse.Move(400, 500); return where(item); });
+            Job("  button down, up: drag mode, selected", () => { drag.msMouse.LButtonDown(400, 500); drag.msMouse.LButtonUp(400, 500); return drag.DragMode + ", \"" + selected() + "\""; });
         }
     }
 }

@@ -16,7 +16,7 @@ using DalviMex.UI;
 using Microsoft.Win32;
 using SolidWorks.Interop.sldworks;
 
-// The helper library on the stand-in host, one job after the other (J8-J19). Run it under Xvfb,
+// The helper library on the stand-in host, one job after the other. Run it under Xvfb,
 // with HOME and MONO_REGISTRY_PATH in a temp folder .
 static class Program
 {
@@ -58,44 +58,44 @@ static class Program
         object[] err = null;
         string s = "";
 
-        Job("J8 host revision", () => app.RevisionNumber());
-        Job("J8 IsValidSWXVersion 2018-2020", () => lib.IsValidSWXVersion(2018, 2020, out err, "PWSimExtender"));
-        Job("J8 IsValidSWXVersion 2015-2018 (not silent)", () => lib.IsValidSWXVersion(2015, 2018, out err, "PWSimExtender", false) + " " + err[1]);
-        Job("J8 IsValidSWXVersion 2021-2023", () => lib.IsValidSWXVersion(2021, 2023, out err, "PWSimExtender") + " " + err[0]);
-        Job("J8 IsSWXVersion 2019 / GetSWXVersion", () => lib.IsSWXVersion(2019) + " / " + lib.GetSWXVersion());
+        Job("host revision", () => app.RevisionNumber());
+        Job("IsValidSWXVersion 2018-2020", () => lib.IsValidSWXVersion(2018, 2020, out err, "PWSimExtender"));
+        Job("IsValidSWXVersion 2015-2018 (not silent)", () => lib.IsValidSWXVersion(2015, 2018, out err, "PWSimExtender", false) + " " + err[1]);
+        Job("IsValidSWXVersion 2021-2023", () => lib.IsValidSWXVersion(2021, 2023, out err, "PWSimExtender") + " " + err[0]);
+        Job("IsSWXVersion 2019 / GetSWXVersion", () => lib.IsSWXVersion(2019) + " / " + lib.GetSWXVersion());
 
-        Job("J9 GetDataPath (nothing set)", () => lib.GetDataPath("PWSimExtender", out s) + " " + s);
-        Job("J9 SetDataPath /data/wellalia", () => lib.SetDataPath("PWSimExtender", "/data/wellalia"));
-        Job("J9 GetDataPath", () => lib.GetDataPath("PWSimExtender", out s) + " " + s);
-        Job("J9 SetDataPath2 /data/solidline", () => lib.SetDataPath2("PWSimExtender", "/data/solidline"));
-        Job("J9 GetDataPath2", () => lib.GetDataPath2("PWSimExtender", out s) + " " + s);
+        Job("GetDataPath (nothing set)", () => lib.GetDataPath("PWSimExtender", out s) + " " + s);
+        Job("SetDataPath /data/wellalia", () => lib.SetDataPath("PWSimExtender", "/data/wellalia"));
+        Job("GetDataPath", () => lib.GetDataPath("PWSimExtender", out s) + " " + s);
+        Job("SetDataPath2 /data/solidline", () => lib.SetDataPath2("PWSimExtender", "/data/solidline"));
+        Job("GetDataPath2", () => lib.GetDataPath2("PWSimExtender", out s) + " " + s);
 
         foreach (var code in new[] { Tuple.Create(4500, "2010/100"), Tuple.Create(12000, "2019/200"), Tuple.Create(14000, "2021/90"), Tuple.Create(12000, "2017/100") })
-            Job("J10 " + code.Item1 + " " + code.Item2 + " service pack / 2 / year", () => lib.GetServicePack(code.Item1, code.Item2) + " / " + lib.GetServicePack2(code.Item1, code.Item2) + " / " + lib.GetVersionYear(code.Item1));
+            Job(code.Item1 + " " + code.Item2 + " service pack / 2 / year", () => lib.GetServicePack(code.Item1, code.Item2) + " / " + lib.GetServicePack2(code.Item1, code.Item2) + " / " + lib.GetVersionYear(code.Item1));
 
         bool expired = false;
         foreach (string version in new[] { "1.0.0.0", "1.0.BETA." + DateTime.Now.ToString("yy.MM.dd"), "1.0.BETA." + DateTime.Now.AddDays(-90).ToString("yy.MM.dd") })
-            Job("J11 IsBetaVersion " + version, () => ((IDalviMex)new cDalviMex(app, false, "PWSimExtender", version, "", "")).IsBetaVersion(out expired) + ", expired " + expired);
+            Job("IsBetaVersion " + version, () => ((IDalviMex)new cDalviMex(app, false, "PWSimExtender", version, "", "")).IsBetaVersion(out expired) + ", expired " + expired);
 
-        Job("J12 ChangeCurrentLanguage (host \"de\")", () => { lib.ChangeCurrentLanguage(); return Thread.CurrentThread.CurrentUICulture.Name; });
-        Job("J13 GetSWXBackgroundColor", () => lib.GetSWXBackgroundColor());
+        Job("ChangeCurrentLanguage (host \"de\")", () => { lib.ChangeCurrentLanguage(); return Thread.CurrentThread.CurrentUICulture.Name; });
+        Job("GetSWXBackgroundColor", () => lib.GetSWXBackgroundColor());
 
-        Job("J14 PWAddinManagerMarkReload (no add-in manager)", () => lib.PWAddinManagerMarkReload());
+        Job("PWAddinManagerMarkReload (no add-in manager)", () => lib.PWAddinManagerMarkReload());
         dynamic manager = new ExpandoObject();
         app.AddInObjects["SolidWorks.Addin.DraveTra"] = manager;
-        Job("J14 PWAddinManagerMarkReload", () => lib.PWAddinManagerMarkReload() + ", bReloadSplashScreen " + manager.bReloadSplashScreen);
+        Job("PWAddinManagerMarkReload", () => lib.PWAddinManagerMarkReload() + ", bReloadSplashScreen " + manager.bReloadSplashScreen);
 
         string ini = Path.Combine(Path.GetTempPath(), "DalviMexExample.ini");
         File.WriteAllText(ini, "[Main]\n;name of the part\nName=Shaft\nDebug=false\n[Paths]\nData=/data\n");
-        Job("J15 LoadINIFile", () => lib.LoadINIFile(ini));
-        Job("J15 GetINISections", () => lib.GetINISections());
-        Job("J15 Main/Name, Main/Missing", () => "\"" + lib.GetINIFileEntryValue("Main", "Name") + "\", \"" + lib.GetINIFileEntryValue("Main", "Missing") + "\"");
+        Job("LoadINIFile", () => lib.LoadINIFile(ini));
+        Job("GetINISections", () => lib.GetINISections());
+        Job("Main/Name, Main/Missing", () => "\"" + lib.GetINIFileEntryValue("Main", "Name") + "\", \"" + lib.GetINIFileEntryValue("Main", "Missing") + "\"");
 
         string regIni = Path.Combine(Path.GetTempPath(), "DalviMexExample-registry.ini");
-        Job("J16 CreateINIFileFromRegistryPath", () => lib.CreateINIFileFromRegistryPath(@"HKEY_CURRENT_USER\SOFTWARE\WellaLia", regIni) + ", INI written " + File.Exists(regIni));
+        Job("CreateINIFileFromRegistryPath", () => lib.CreateINIFileFromRegistryPath(@"HKEY_CURRENT_USER\SOFTWARE\WellaLia", regIni) + ", INI written " + File.Exists(regIni));
 
-        Job("J17 UseFlexNet", () => lib.UseFlexNet(ref s) + " \"" + s + "\"");
-        Job("J17 CheckForLicenseSilent", () => lib.CheckForLicenseSilent(ref s) + " \"" + s + "\"");
+        Job("UseFlexNet", () => lib.UseFlexNet(ref s) + " \"" + s + "\"");
+        Job("CheckForLicenseSilent", () => lib.CheckForLicenseSilent(ref s) + " \"" + s + "\"");
         // The licence server stand-in on a free port of this machine, and the licence dialog's server setting pointed at it.
         TcpListener probe = new TcpListener(IPAddress.Loopback, 0);
         probe.Start();
@@ -108,24 +108,24 @@ static class Program
         // The licence manager's dialogs on a thread of their own: when one fails to open, later dialogs of its thread do not open either.
         Thread thread = new Thread(() =>
         {
-            using (OnDialog(d => { })) Job("J17 CheckForLicense", () => lib.CheckForLicense(ref s) + " \"" + s + "\"");
-            using (OnDialog(d => { })) Job("J17 ShowLicenseForm", () => lib.ShowLicenseForm(ref s) + " \"" + s + "\"");
+            using (OnDialog(d => { })) Job("CheckForLicense", () => lib.CheckForLicense(ref s) + " \"" + s + "\"");
+            using (OnDialog(d => { })) Job("ShowLicenseForm", () => lib.ShowLicenseForm(ref s) + " \"" + s + "\"");
         });
         thread.SetApartmentState(ApartmentState.STA);
         thread.Start();
         thread.Join();
-        Job("J17 ReturnFloatingLicense", () => { lib.ReturnFloatingLicense(); return "done"; });
+        Job("ReturnFloatingLicense", () => { lib.ReturnFloatingLicense(); return "done"; });
         server.Kill();
         string licence = Path.GetTempFileName();
         Registry.LocalMachine.CreateSubKey(@"SOFTWARE\WellaLia").SetValue("use_flexnet", 1);
         Registry.LocalMachine.CreateSubKey(@"SOFTWARE\WellaLia").SetValue("license_file", licence);
         IDalviMex libSolidLine = new cDalviMex(app, false, "PWSimExtender", "1.0.0.0", "", "");
-        Job("J17 SolidLine UseFlexNet", () => libSolidLine.UseFlexNet(ref s) + " " + s);
-        Job("J17 SolidLine CheckForLicense", () => libSolidLine.CheckForLicense(ref s) + " \"" + s + "\"");
-        Job("J17 SolidLine ShowLicenseForm", () => libSolidLine.ShowLicenseForm(ref s) + " \"" + s.Replace("\n", "|") + "\"");
-        Job("J17 SolidLine ReturnFloatingLicense", () => { libSolidLine.ReturnFloatingLicense(); return "done"; });
+        Job("SolidLine UseFlexNet", () => libSolidLine.UseFlexNet(ref s) + " " + s);
+        Job("SolidLine CheckForLicense", () => libSolidLine.CheckForLicense(ref s) + " \"" + s + "\"");
+        Job("SolidLine ShowLicenseForm", () => libSolidLine.ShowLicenseForm(ref s) + " \"" + s.Replace("\n", "|") + "\"");
+        Job("SolidLine ReturnFloatingLicense", () => { libSolidLine.ReturnFloatingLicense(); return "done"; });
 
-        Job("J18 FormIniDialog: Main/Name := Hub, saved", () =>
+        Job("FormIniDialog: Main/Name := Hub, saved", () =>
         {
             FormIniDialog form = new FormIniDialog(ini);
             form.Show();
@@ -140,12 +140,12 @@ static class Program
             return File.ReadAllText(ini).Replace("\r", "").Replace("\n", "|");
         });
 
-        Job("J19 MessageForm (Yes/No, answered Yes)", () =>
+        Job("MessageForm (Yes/No, answered Yes)", () =>
         {
             using (OnDialog(d => ((Button)d.Controls.Find("YesBtn", true)[0]).PerformClick()))
                 return new MessageForm("Version", "Only versions 2018-2020 guaranteed.", true, false, MessageBoxButtons.YesNo).ShowDialog();
         });
-        Job("J19 FormTemplate with toolbar, closed by its close button", () =>
+        Job("FormTemplate with toolbar, closed by its close button", () =>
         {
             FormTemplate form = new FormTemplate();
             CustomFormToolbar toolbar = new CustomFormToolbar { UsedForm = form };
@@ -155,7 +155,7 @@ static class Program
             typeof(Control).GetMethod("OnClick", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(toolbar.Controls[2], new object[] { EventArgs.Empty });
             return "closed " + form.IsDisposed;
         });
-        Job("J19 CustomVerticalTabMenu: click \"Fatigue\"", () =>
+        Job("CustomVerticalTabMenu: click \"Fatigue\"", () =>
         {
             Form form = new Form();
             TabControl tabs = new TabControl();
@@ -172,7 +172,7 @@ static class Program
             form.Close();
             return "buttons " + string.Join("/", buttons.Select(b => b.Text)) + ", selected tab " + selected;
         });
-        Job("J19 CustomImageButton: hover, leave", () =>
+        Job("CustomImageButton: hover, leave", () =>
         {
             CustomImageButton button = new CustomImageButton { ImageNormal = new System.Drawing.Bitmap(12, 12), ImageHover = new System.Drawing.Bitmap(12, 12) };
             MethodInfo raise = typeof(Control).GetMethod("OnMouseHover", BindingFlags.Instance | BindingFlags.NonPublic);

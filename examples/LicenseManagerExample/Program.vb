@@ -1,4 +1,4 @@
-' Example: the licence manager library (jobs J1 to J7) against the licence server stand-in on 127.0.0.1.
+' Example: the licence manager library against the licence server stand-in on 127.0.0.1.
 Imports System.Net.Sockets
 Imports Microsoft.Win32
 Imports PWLicenseManager_Lib
@@ -23,29 +23,29 @@ Module Program
             lm.AccessPass2 = License_Tormebex.liLicenseKey
 
             lm.LicenseActivateSilent(sServer, PRODUCT, 90, "example", True, 5000, "2.0")
-            Console.WriteLine("J1 silent activation: valid=" & lm.LicenseIsValid & ", reason: " & lm.ReasonForFail)
+            Console.WriteLine("silent activation: valid=" & lm.LicenseIsValid & ", reason: " & lm.ReasonForFail)
 
             key.SetValue("ProxyServerHost", "127.0.0.1")
             key.SetValue("ProxyServerPort", sPort)
             ' Loopback addresses never go through a proxy: this name is reached through the proxy (the stand-in) alone.
             lm.InitWithAuthProxy(False, PRODUCT, "licence-server.invalid", 90, "", "", "example", True)
-            Console.WriteLine("J2 activation through the stored proxy " & lm.DefaultProxyHost & ":" & lm.DefaultProxyPort & ": valid=" & lm.LicenseIsValid & ", reason: " & lm.ReasonForFail)
+            Console.WriteLine("activation through the stored proxy " & lm.DefaultProxyHost & ":" & lm.DefaultProxyPort & ": valid=" & lm.LicenseIsValid & ", reason: " & lm.ReasonForFail)
 
-            Console.WriteLine("J3 return: successful=" & lm.LicenseReturnSilent(sServer, PRODUCT, "example", True, 5000) & ", reason: " & lm.ReasonForFail)
+            Console.WriteLine("return: successful=" & lm.LicenseReturnSilent(sServer, PRODUCT, "example", True, 5000) & ", reason: " & lm.ReasonForFail)
 
-            Console.WriteLine("J4 local licence exists and is valid: " & lm.CheckLocalLicenseExistsAndValid(PRODUCT))
+            Console.WriteLine("local licence exists and is valid: " & lm.CheckLocalLicenseExistsAndValid(PRODUCT))
 
             For Each sVersion As String In {"2.0", "2.1"}
                 Dim sLong As String = "", sShort As String = "", sError As String = ""
                 Dim bNewer As Boolean = LicenseControl.CheckForNewVersion(sServer, PRODUCT, sVersion, sLong, sShort, sError)
-                Console.WriteLine("J6 version " & sVersion & ": newer=" & bNewer & ", " & sShort.Replace(vbCrLf, " ") & sError)
+                Console.WriteLine("version " & sVersion & ": newer=" & bNewer & ", " & sShort.Replace(vbCrLf, " ") & sError)
             Next
 
-            Console.WriteLine("J7 expires='" & lm.LicenseExpiresDate & "', serial='" & lm.SolidWorksSerial & "', in use=" & lm.LicensesInUse & _
+            Console.WriteLine("expires='" & lm.LicenseExpiresDate & "', serial='" & lm.SolidWorksSerial & "', in use=" & lm.LicensesInUse & _
                               ", overall=" & lm.LicensesOverall & ", error text: " & lm.ErrorText)
 
             lm.LicenseActivateForm(sServer, PRODUCT, 90, "example", True, 5000, "2.0", "", True)
-            Console.WriteLine("J5 dialog closed; local licence valid: " & lm.CheckLocalLicenseExistsAndValid(PRODUCT))
+            Console.WriteLine("dialog closed; local licence valid: " & lm.CheckLocalLicenseExistsAndValid(PRODUCT))
         Finally
             server.Kill()
         End Try
