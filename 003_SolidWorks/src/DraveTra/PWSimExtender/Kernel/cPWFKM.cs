@@ -481,12 +481,12 @@ namespace DraveTra.PWSimExtender.Kernel
                         // up with node_id.ToString(), so both sides must format the id the same
                         // way.
                         string node_id_stress_string          = stressValuesForAllNodes[i].ToString();
-                        object[] v = new object[12] { stressValuesForAllNodes[  i], stressValuesForAllNodes[  i+1], stressValuesForAllNodes[  i+2], stressValuesForAllNodes[  i+3],
+                        object[] nodeStressBlock = new object[12] { stressValuesForAllNodes[  i], stressValuesForAllNodes[  i+1], stressValuesForAllNodes[  i+2], stressValuesForAllNodes[  i+3],
                                                           stressValuesForAllNodes[i+4], stressValuesForAllNodes[i+5], stressValuesForAllNodes[i+6], stressValuesForAllNodes[i+7],
                                                           stressValuesForAllNodes[i+8], stressValuesForAllNodes[i+9], stressValuesForAllNodes[i+10], stressValuesForAllNodes[i+11] };
                         // TryAdd keeps the first block for an id, so a repeated node id never
                         // overwrites earlier stresses.
-                        dictStressValues.TryAdd(node_id_stress_string, v);
+                        dictStressValues.TryAdd(node_id_stress_string, nodeStressBlock);
                         progress.bw.ReportProgress(percentage);
                         if (progress.bw.CancellationPending)
                         {
@@ -555,9 +555,9 @@ namespace DraveTra.PWSimExtender.Kernel
                     {
                         try
                         {
-                            var g = elements.ElementAt(i);
-                            var id = g.Key;
-                            var elem = g.Value;
+                            var pair = elements.ElementAt(i);
+                            var id = pair.Key;
+                            var elem = pair.Value;
                             elem.FindNearestNodeForSurfaceNode(this.cwMesh, this.cFKMCalc.auslastungInput.dDelta_S,
                                                                 nodesSolid, solidNodes, this.dictSurfaceNodes,
                                                                 this.dictInteriorNodes, dictStressValues, this.SwModel);
@@ -899,15 +899,15 @@ namespace DraveTra.PWSimExtender.Kernel
             // starts after them.
             for (int i = 0; i <= nidsArray.GetUpperBound(0); i++)
             {
-                object[] o = new object[(int)numNormalsArray[i]];
+                object[] nodeNormals = new object[(int)numNormalsArray[i]];
                 for (int j = 0; j < (int)numNormalsArray[i]; j++)
                 {
-                    o[j] = new double[] { (double)normalVectorsArray[v], (double)normalVectorsArray[v + 1], (double)normalVectorsArray[v + 2] };
+                    nodeNormals[j] = new double[] { (double)normalVectorsArray[v], (double)normalVectorsArray[v + 1], (double)normalVectorsArray[v + 2] };
                     v += 3;
                 }
                 // Node ids are cast to int before being widened to the long key, so ids past int
                 // range would not fit.
-                output.TryAdd((int)nidsArray[i], o);
+                output.TryAdd((int)nidsArray[i], nodeNormals);
             }
             return output;
         }
